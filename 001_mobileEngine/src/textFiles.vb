@@ -1,0 +1,40 @@
+Imports System.IO
+Module textFiles
+
+    Public connString As String = Nothing
+    Public myDBString As String = Nothing
+    Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, ByVal append As Boolean, Optional ByVal ErrInfo As String = "") As Boolean
+        Dim bAns As Boolean = False
+        Dim objReader As StreamWriter
+        Try
+
+            objReader = New StreamWriter(FullPath, append)
+            objReader.Write(strData)
+            objReader.Close()
+            bAns = True
+
+        Catch Ex As Exception
+
+        End Try
+        Return bAns
+    End Function
+    Public Function ReadFile(ByVal fileNm As String) As String
+        Dim objReader As StreamReader
+        Try
+
+            objReader = New StreamReader(fileNm)
+            Dim fileData As String = Nothing
+            Dim i As Integer = 0
+            objReader.BaseStream.Position = 0
+            Do While objReader.Peek() > -1
+                fileData += objReader.ReadLine() + vbCrLf
+                i += 1
+            Loop
+            objReader.Close()
+            Return fileData
+        Catch Ex As Exception
+            Return "Error reading file"
+        End Try
+    End Function
+
+End Module
