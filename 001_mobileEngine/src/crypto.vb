@@ -124,3 +124,13 @@ Public Class xmlHandler
 
   End Function
 End Class
+
+'String encryption with the same Rijndael key and IV as xmlHandler, returned as Base64
+Public Class encryption
+  Public Function encryptString(ByVal plainText As String) As String
+    Dim rijndael As New System.Security.Cryptography.RijndaelManaged
+    Dim plainBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(plainText)
+    Dim encryptor As System.Security.Cryptography.ICryptoTransform = rijndael.CreateEncryptor(New Byte(23) {}, New Byte(15) {})
+    Return Convert.ToBase64String(encryptor.TransformFinalBlock(plainBytes, 0, plainBytes.Length))
+  End Function
+End Class

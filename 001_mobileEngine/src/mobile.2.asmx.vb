@@ -397,7 +397,7 @@ Partial Public Class mobile
 
 
         Dim dsGetCountries As New DataSet
-        dsGetCountries = ExecuteSP("getListenerInstance", SPparam5, System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+        ExecuteSP("getListenerInstance", SPparam5, System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
 
         Return SPparam5(3).Value
     End Function

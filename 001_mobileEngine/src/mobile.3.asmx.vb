@@ -7,6 +7,7 @@ Imports System.Net.Mail
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
+Imports Configuration = System.Configuration
 
 
 Partial Public Class mobile
@@ -42,6 +43,11 @@ Partial Public Class mobile
             End If
         End Try
     End Function
+
+    'Adds a row to the event log of a despatch, as ADLHEventLog does
+    Private Sub BRIROTOEventLog(ByVal ReferenceID1 As String, ByVal requestName As String, ByVal responseName As String, ByVal ReferenceID2 As String)
+        ADLHEventLog(ReferenceID1, requestName, responseName, ReferenceID2)
+    End Sub
 
     <WebMethod()> _
     Public Function LogMessageToLSN(ByVal ResponseID As String, _

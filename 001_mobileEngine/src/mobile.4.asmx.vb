@@ -133,7 +133,7 @@ Partial Public Class mobile
 #End Region
 
 #Region "app version 3.5.02"
-    <WebMethod()> Public Function sendMsgToDevice(ByVal deviceID As String, ByVal msg As String, Optional ByVal userID As String = Nothing) As boolMessage
+    <WebMethod()> Public Function sendMsgToDevice(ByVal deviceID As String, ByVal msg As String) As boolMessage
         Return TCPclient(deviceID, msg)
     End Function
 #End Region

@@ -337,7 +337,7 @@ Partial Public Class mobile
                                  ByVal surname As String, _
                                  ByVal langID As Integer, _
                                  ByVal jobID As Integer, _
-                                 Optional ByVal email As String = Nothing) As boolMessage
+                                 ByVal email As String) As boolMessage
         Try
 
             If usernm = Nothing Then Return New boolMessage(False, messages.getMessage(6))

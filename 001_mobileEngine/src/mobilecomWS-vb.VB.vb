@@ -255,7 +255,7 @@ Public Class loginItem
         usrGrade = Nothing
     End Sub
 
-    Public Sub New(ByVal successLogin As Boolean, ByVal loginMsg As String, ByVal userID As String, ByVal userFile As Byte(), ByVal clientID As Integer, ByVal login_ID As Integer, ByVal lang_ID As Integer, ByVal user_Type As String, ByVal user_Grade As String)
+    Public Sub New(ByVal successLogin As Boolean, ByVal loginMsg As String, ByVal userID As String, ByVal userFile As Byte(), ByVal clientID As Integer, ByVal login_ID As Integer, ByVal lang_ID As Integer, Optional ByVal user_Type As String = Nothing, Optional ByVal user_Grade As String = Nothing)
         succLogin = successLogin
         logMsg = loginMsg
         usrID = userID
@@ -993,19 +993,18 @@ Public Class Area
     End Sub
 #End Region
 End Class
-Module errorHandler
+Public Module errorHandler
 
 
     ''' <summary>
-    ''' CodeBase is a file URI, and GetDirectoryName turns it into a path starting "file:\".
-    ''' Removing that prefix and every "\bin" puts the log in the site root, e.g.
-    ''' "file:\C:\site\bin" becomes "C:\site\errorLog.xml".
+    ''' CodeBase is a file URI, read as a local path. Removing every "bin" folder from it puts the
+    ''' log in the site root, e.g. "file:///srv/site/bin/mobileEngine.dll" gives "/srv/site/errorLog.xml".
     ''' </summary>
-    Public errorFile As String = Replace(Replace(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString()) & "\errorLog.xml", "file:\", Nothing), "\bin", Nothing)
+    Public errorFile As String = Path.Combine(Replace(Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), Path.DirectorySeparatorChar & "bin", Nothing), "errorLog.xml")
     ''' <summary>
     ''' Same derivation as errorFile, so logger.txt also lands in the site root.
     ''' </summary>
-    Public logger As String = Replace(Replace(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString()) & "\logger.txt", "file:\", Nothing), "\bin", Nothing)
+    Public logger As String = Path.Combine(Replace(Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), Path.DirectorySeparatorChar & "bin", Nothing), "logger.txt")
 
     ''' <summary>
     ''' One flag per thread, so a request busy logging to the database never diverts errors from
@@ -1368,11 +1367,11 @@ Public Class responseInfo
 End Class
 Module settings
     ''' <summary>
-    ''' Unlike the errorHandler paths, "\bin" is kept, so config.ini and logTest.txt sit in the
-    ''' assembly's own folder, e.g. "C:\site\bin\config.ini".
+    ''' Unlike the errorHandler paths, "bin" is kept, so config.ini and logTest.txt sit in the
+    ''' assembly's own folder, e.g. "/srv/site/bin/config.ini".
     ''' </summary>
-    Public settingsFile As String = Replace(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString()) & "\config.ini", "file:\", Nothing)
-    Public logFile As String = Replace(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString()) & "\logTest.txt", "file:\", Nothing)
+    Public settingsFile As String = Path.Combine(Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "config.ini")
+    Public logFile As String = Path.Combine(Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "logTest.txt")
     ''' <summary>
     ''' Any failure, including a missing or unreadable config.ini, returns Nothing instead of
     ''' throwing.

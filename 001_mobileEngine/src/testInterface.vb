@@ -284,8 +284,8 @@ Public Class testInterface
             For i As Integer = 0 To UBound(foundResources)
                 Dim resR As DataRow = foundResources(i)
                 ' Each item keeps resID as its integer key and shows "resID : resName", e.g. "4 :
-                ' logo"; ComboBox4_SelectedIndexChanged reads the key back through taskID.
-                Dim currItem As New comboItem(CInt(resR("resID").ToString), resR("resID").ToString & " : " & resR("resName").ToString)
+                ' logo"; ComboBox4_SelectedIndexChanged reads the key back through intValue.
+                Dim currItem As New intMessage(CInt(resR("resID").ToString), resR("resID").ToString & " : " & resR("resName").ToString)
                 ComboBox4.Items.Add(currItem)
             Next
             TextBox11.Text = OpenFileDialog1.FileName
@@ -316,9 +316,9 @@ Public Class testInterface
             Dim xml As New xmlHandler
 
             Dim dset As DataSet = FillDataSet(TextBox11.Text.Trim)
-            ' The selected item must be a comboItem added by Button5_Click_1, since the cast reads
-            ' its taskID.
-            Dim foundResources() As DataRow = dset.Tables("resource").Select("resID='" & CType(ComboBox4.Items(ComboBox4.SelectedIndex), comboItem).taskID & "'")
+            ' The selected item must be an intMessage added by Button5_Click_1, since the cast reads
+            ' its intValue.
+            Dim foundResources() As DataRow = dset.Tables("resource").Select("resID='" & CType(ComboBox4.Items(ComboBox4.SelectedIndex), intMessage).intValue & "'")
 
 
             If foundResources.Length > 0 Then
@@ -380,7 +380,7 @@ Public Class testInterface
             ' control message text.
             Dim msgToSend As String = "<INSTRUCTION><MESSAGE>" & TextBox20.Text.Trim
 
-            response = mob.sendMsgToDevice("50006F0063006B0065007400500043000000-4D534D37585858383737453630383900", msgToSend, Nothing)
+            response = mob.sendMsgToDevice("50006F0063006B0065007400500043000000-4D534D37585858383737453630383900", msgToSend)
             MsgBox(response.message)
         End If
 
