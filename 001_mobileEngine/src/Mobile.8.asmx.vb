@@ -23,6 +23,7 @@ Partial Public Class mobile
     ''' Returns every row mb_GetUpdateDetails gives for the device. Unlike checkForUpdates, database
     ''' errors reach the caller instead of being logged and swallowed.
     ''' </summary>
+    <WebMethod()> _
     Public Function checkForUpdates_New(ByVal deviceID As String) As DataSet
         ' here we need to check for any updates that we need to send to the handset
         Dim db As Database = Nothing
@@ -59,6 +60,7 @@ Partial Public Class mobile
     ''' <summary>
     ''' Same error behaviour as checkForUpdates_New, for a single update chosen by updateID.
     ''' </summary>
+    <WebMethod()> _
     Public Function getSpecificUpdate(ByVal deviceID As String, ByVal updateID As Integer) As DataSet
         ' here we need to get specific updates that we need to send to the handset
         Dim db As Database = Nothing
@@ -97,6 +99,7 @@ Partial Public Class mobile
     ''' Convert.ToString turns a Nothing or DBNull scalar into "", so a missing section comes back
     ''' as an empty string rather than Nothing.
     ''' </summary>
+    <WebMethod()> _
     Public Function getSection(ByVal sectionID As Integer, ByVal deviceID As String) As String
         ' here we get the section data for the update file
         Dim db As Database = Nothing
@@ -128,6 +131,7 @@ Partial Public Class mobile
     ''' Progress for the device and update is recorded by mb_ConfirmUpdateCompleted. Errors are
     ''' rethrown to the caller.
     ''' </summary>
+    <WebMethod()> _
     Public Sub confirmUpdateCompleted(ByVal deviceID As String, ByVal updateID As Integer)
         ' here we get a list of any updates for the device and update the devices progress for each
 
@@ -177,6 +181,7 @@ Partial Public Class mobile
     ''' Delivers at most one pending update per call. Application files are split into batches and
     ''' progress is recorded per device in mb_deviceUpdate.
     ''' </summary>
+    <WebMethod()> _
     Public Function checkForUpdates(ByVal deviceID As String) As updateItem
         ' here we need to check for any updates that we need to send to the handset
 
@@ -351,6 +356,7 @@ Partial Public Class mobile
     ''' Returns a two-element array: (0) resName and (1) resData. With no matching row both elements
     ''' are Nothing. On any error the array itself is Nothing.
     ''' </summary>
+    <WebMethod()> _
     Function getResource(ByVal resID As Integer) As String()
 
         Dim result(1) As String
@@ -398,6 +404,7 @@ Partial Public Class mobile
     ''' Returns a three-element array: (0) OBNumber, (1) MapData and (2) RefreshDate. With no row
     ''' the elements are Nothing and an FUMNA event is logged. On error the array is Nothing.
     ''' </summary>
+    <WebMethod()> _
     Function getResourceFUMap(ByVal responseID As Integer) As String()
 
         Dim result(2) As String
@@ -482,6 +489,7 @@ Partial Public Class mobile
     ''' Returns a one-element array holding only RefreshDate, so the handset can check a map's age
     ''' without downloading MapData.
     ''' </summary>
+    <WebMethod()> _
     Function getResourceFUMapRefresh(ByVal responseID As Integer) As String()
 
         Dim result(0) As String
@@ -526,6 +534,7 @@ Partial Public Class mobile
     ''' Failures come back as boolMessage(False, message) instead of an exception, so the handset
     ''' receives the error text in the response.
     ''' </summary>
+    <WebMethod()> _
     Public Function uploadFindUMap(ByVal deviceID As String, ByVal OBnumber As String, ByVal refreshDate As DateTime, ByVal mapData As String) As boolMessage
         'based on what is put in there during the checkCustomerDetails section
         Dim db As Database = Nothing
@@ -558,7 +567,8 @@ Partial Public Class mobile
     ''' Same contract as uploadFindUMap: True with an empty message on success, False with the
     ''' exception text otherwise.
     ''' </summary>
-    Public Function uploadUserProfiletoDB(ByVal deviceID As String, ByVal OBnumber As String, ByVal Age As String, ByVal Gender As String, ByVal Height As String, ByVal HairColour As String, ByVal EyeColour As String, ByVal Build As String, ByVal Ethnicity As String, ByVal Nationality As String, ByVal Language As String, ByVal VehicleRegistration As String, ByVal VehicleMake As String, ByVal VehicleBodyType As String, ByVal VehicleColour As String, ByVal MedicalInstructions As String, ByVal MedicalSymptoms As String, ByVal Photo As String) As boolMessage
+    <WebMethod()> _
+    Public Function uploadUserProfiletoDB(ByVal deviceID As String, ByVal OBnumber As String, ByVal Age As String, ByVal Gender As String, ByVal Height As String, ByVal HairColour As String, ByVal EyeColour As String, ByVal Build As String, ByVal Ethnicity As String, ByVal Nationality As String, ByVal Language As String, <System.Xml.Serialization.XmlElement("VehicleReg")> ByVal VehicleRegistration As String, ByVal VehicleMake As String, <System.Xml.Serialization.XmlElement("VehicleBody")> ByVal VehicleBodyType As String, ByVal VehicleColour As String, ByVal MedicalInstructions As String, ByVal MedicalSymptoms As String, <System.Xml.Serialization.XmlElement("Picture")> ByVal Photo As String) As boolMessage
         'based on what is put in there during the checkCustomerDetails section
         Dim db As Database = Nothing
         Dim cmd As DbCommand = Nothing
@@ -792,6 +802,7 @@ Partial Public Class mobile
     ''' Returns the text for one string in one language. Both "no entry" and an error give Nothing,
     ''' so callers cannot tell the two apart.
     ''' </summary>
+    <WebMethod()> _
     Function getLanguageString(ByVal stringID As Integer, ByVal langID As Integer) As String
 
         Dim result As String = Nothing

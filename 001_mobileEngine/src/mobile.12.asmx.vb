@@ -184,7 +184,7 @@ Partial Public Class mobile
     ''' and not passed back to the caller.
     ''' </summary>
     <WebMethod()>
-    Public Function ResetArea(ByVal areaCode As String, ByVal deviceID As String) As boolMessage
+    Public Function resetArea(ByVal areaCode As String, ByVal deviceID As String) As boolMessage
         Dim dB As Database = Nothing
         Dim dbCmd As DbCommand = Nothing
 
@@ -208,9 +208,10 @@ Partial Public Class mobile
         End Try
     End Function
 
-    Public Sub logErrorNew(ByVal errMsg As String, ByVal innerExc As String, ByVal errStackTrace As String,
+    <WebMethod()> _
+    Public Sub logErrorNew(ByVal errMsg As String, <System.Xml.Serialization.XmlElement("errInnerEx")> ByVal innerExc As String, ByVal errStackTrace As String,
                            ByVal errID As Integer, ByVal application As String, ByVal clientID As Integer,
-                           Optional ByVal errorParams As String = Nothing)
+                           ByVal errorParams As String)
         ' The outer Try swallows everything, so a failure to log never reaches the caller.
         Try
 
@@ -255,6 +256,7 @@ Partial Public Class mobile
         End Try
     End Sub
 
+    <WebMethod()> _
     Public Sub getListenerSystemInformation(ByVal dSet As DataSet, ByVal clientID As Integer)
         Dim dRows, aVRows As DataRow()
 

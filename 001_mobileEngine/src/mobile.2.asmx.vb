@@ -485,6 +485,7 @@ Partial Public Class mobile
 
 #Region "New IP address registration"
 
+    <WebMethod()> _
     Public Function notifyIPaddressChange(ByVal deviceID As String, ByVal IPaddress As String, ByVal clientID As String) As boolMessage
         Dim addr As String = Nothing
         Dim vers As String = Nothing
@@ -578,6 +579,7 @@ Partial Public Class mobile
     End Function
 
 
+    <WebMethod()> _
     Public Function notifyIPaddressChange_new(ByVal deviceID As String, ByVal IPaddress As String, ByVal clientID As String, ByVal versionNo As String, ByVal IMEI As String) As boolMessage
 
         'get database class

@@ -140,8 +140,8 @@ Partial Public Class mobile
     End Function
 
     <WebMethod()> _
-    Public Function logOut(ByVal userID As String, _
-                           ByVal deviceID As String, _
+    Public Function logout(ByVal userID As String, _
+                           <System.Xml.Serialization.XmlElement("mobileDeviceID")> ByVal deviceID As String, _
                            ByVal vehicleID As String) As boolMessage
 
         Dim db As Database = Nothing

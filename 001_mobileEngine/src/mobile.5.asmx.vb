@@ -384,7 +384,7 @@ Partial Public Class mobile
     End Function
 
     <WebMethod()> _
-       Public Function logArrivalFIndU(ByVal responseID As Integer, ByVal arriveLat As String, ByVal arriveLong As String) As boolMessage
+       Public Function logArrivalFindU(ByVal responseID As Integer, ByVal arriveLat As String, ByVal arriveLong As String) As boolMessage
         Dim db As Database = Nothing
         Dim dbCommand As System.Data.Common.DbCommand = Nothing
         Dim msg As String = Nothing
@@ -418,7 +418,7 @@ Partial Public Class mobile
 
 
     <WebMethod()> _
-    Public Function logOutOfAreaArrival(ByVal responseID As Integer, ByVal latitude As String, ByVal longitude As String) As boolMessage
+    Public Function logOutOfAreaArrival(ByVal responseID As Integer, <System.Xml.Serialization.XmlElement("arriveLat")> ByVal latitude As String, <System.Xml.Serialization.XmlElement("arriveLong")> ByVal longitude As String) As boolMessage
         Dim db As Database = Nothing
         Dim dbCommand As System.Data.Common.DbCommand = Nothing
         Dim msg As String = Nothing

@@ -173,7 +173,7 @@ Partial Public Class mobile
 #End Region
 #Region "Send Please Call Me Form_New"
     <WebMethod(Description:="Lodges the users call me Request into the database. Requestingh a call from the communcaitons Centre")> _
-    Public Function SendCallMe(ByVal deviceID As String) As boolMessage
+    Public Function sendCallMe(ByVal deviceID As String) As boolMessage
 
         ' Declaring
         Dim db As Database = Nothing
@@ -531,7 +531,7 @@ Partial Public Class mobile
     ' ----          ----------      --------------------------------------------------------
     '################################################################################
     <WebMethod(Description:="Returns the current vehicleID number from the Live system")> _
-    Public Function getVehicleID(ByVal registration As String, ByVal deviceID As String) As String
+    Public Function getVehicleID(<System.Xml.Serialization.XmlElement("regNo")> ByVal registration As String, ByVal deviceID As String) As String
         Dim vehicleID As String = Nothing
         Try
             Dim conn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)

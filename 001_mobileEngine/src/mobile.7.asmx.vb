@@ -661,6 +661,7 @@ Partial Public Class mobile
     ''' Records a new call-out with status 'new' and done=0. The user is taken from the device's
     ''' 'Open' login row. With no such row, userID stays 0 and the call is still inserted.
     ''' </summary>
+    <WebMethod()> _
     Public Function logTechCall(ByVal deviceID As String, ByVal apptDate As String, ByVal address As String, ByVal faultType As String, ByVal jobID As Integer, ByVal notes As String, ByVal latitude As String, ByVal longitude As String, ByVal barcode As String, ByVal custCode As String) As boolMessage
         Dim retVal As boolMessage
         Dim userID As Integer = 0

@@ -197,6 +197,7 @@ Partial Public Class mobile
 #Region "Device Instruction Functions"
     ' This function will allow the Client Administrator to send a message to the mobile Device from the Web Client
 
+    <WebMethod()> _
     Public Function sendMsgFromWebClient(ByVal userID As Integer, ByVal recip() As String, ByVal clientID As Integer, ByVal msg As String, ByVal parentID As Integer) As boolMessage
 
     End Function
@@ -352,6 +353,7 @@ Partial Public Class mobile
     ' Function to check for the presence of Panic alarms that have not been thrown yet. This function is used within the
     ' drone function and will check to see if any panic alarms have been sent to the server from the devices
 
+    <WebMethod()> _
     Public Function getPanic(ByVal clientID As Integer, ByVal err As String) As communication()
         ' Stays Nothing when no alarm matches, so callers get Nothing rather than an empty array.
         Dim panicList() As communication = Nothing
@@ -450,6 +452,7 @@ Partial Public Class mobile
         Return panicList
     End Function
     ' Function to test a signal from within the WAP
+    <WebMethod()> _
     Public Function sendTestData(ByVal deviceID As String, ByVal notifyID As Integer, ByVal notifyType As String, ByVal jobLink As Integer, ByVal OBNumber As String, ByVal signalTime As String, ByVal alarmType As String, ByVal zone As String, ByVal zoneDesc As String, ByVal actualInfo As String, ByVal rawData As String, ByVal decoder As String, ByVal transmitter As String) As boolMessage
         ' Test signals are stored with done=0. Nothing strings are stored as empty strings, and
         ' signalTime is stored as the text supplied.

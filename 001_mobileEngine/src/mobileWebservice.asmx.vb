@@ -15,6 +15,7 @@ Partial Public Class mobile
 
 #Region "Take a break"
 
+    <WebMethod()> _
     Public Function administerBreak(ByVal breakID As Integer, ByVal instruction As String, ByVal reason As String, ByVal timeLimit As Decimal, ByVal deviceID As String) As boolMessage
         Dim db As Database = Nothing
         Dim cmd As DbCommand = Nothing
@@ -125,6 +126,7 @@ Partial Public Class mobile
 #End Region
 
 #Region "respondToCall"
+    <WebMethod()> _
     Public Function respondToCall(ByVal responseID As Integer, ByVal deviceID As String, ByVal vehicleID As String, ByVal userID As String, ByVal action As String) As intMessage
         Dim db As Database = Nothing
         Dim cmd As DbCommand = Nothing
@@ -176,6 +178,7 @@ Partial Public Class mobile
 #End Region
 
 #Region "respondToCallFindU"
+    <WebMethod()> _
     Public Function respondToCallFindU(ByVal responseID As Integer, ByVal deviceID As String, ByVal vehicleID As String, ByVal userID As String, ByVal action As String) As intMessage
         Dim db As Database = Nothing
         Dim cmd As DbCommand = Nothing
@@ -228,6 +231,7 @@ Partial Public Class mobile
 
 #Region "fileReasonForDecline"
 
+    <WebMethod()> _
     Public Function fileReasonForDecline(ByVal responseID As Integer, ByVal reason As String, ByVal latitude As String, ByVal longitude As String) As boolMessage
         Try
 
@@ -244,7 +248,8 @@ Partial Public Class mobile
         End Try
     End Function
 
-    Public Function fileReasonForDeclineFIndU(ByVal responseID As Integer, ByVal reason As String, ByVal latitude As String, ByVal longitude As String) As boolMessage
+    <WebMethod()> _
+    Public Function fileReasonForDeclineFindU(ByVal responseID As Integer, ByVal reason As String, ByVal latitude As String, ByVal longitude As String) As boolMessage
         Try
 
             Dim mainDBConn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
@@ -262,6 +267,7 @@ Partial Public Class mobile
 #End Region
 
 #Region "Reset Device Status"
+    <WebMethod()> _
     Public Function resetDeviceStatus(ByVal deviceID As String, ByVal clientID As Integer, ByVal newStatus As String, ByVal areaID As String, ByVal vehicleID As String) As boolMessage
         Try
 
