@@ -972,6 +972,11 @@ BEGIN
   END
   IF @instruction = 'decline'
   BEGIN
+    IF NOT EXISTS (SELECT breakID FROM mb_Breaks WHERE deviceID = @deviceID AND (status = 'requested' OR status = 'approved'))
+    BEGIN
+      SELECT -1
+      RETURN
+    END
     UPDATE mb_Breaks SET status = 'denied', startTime = getDate(), reason = @reason, done = 0, retry = 0
       WHERE breakID = (SELECT TOP 1 breakID FROM mb_Breaks WHERE deviceID = @deviceID AND (status = 'requested' OR status = 'approved') ORDER BY requestDate DESC)
     UPDATE mb_loginTable SET status = 'Open' WHERE deviceID = @deviceID AND status = 'On Break'

@@ -548,7 +548,7 @@ Module TSql
     End Sub
 
     Sub SelectAssign(t As List(Of Tok), c As Ctx)
-        Dim j = 1, vars As New List(Of String), q As New List(Of Tok) From {t(0)}
+        Dim j = 1, vars As New List(Of String), q As New List(Of Tok) From {t(0)}, exprs As New List(Of Tok)
         Do
             vars.Add(t(j).Text)
             Dim e = j + 2, d = 0
@@ -559,11 +559,22 @@ Module TSql
                 e += 1
             End While
             If q.Count > 1 Then q.Add(New Tok("p"c, ","))
-            q.AddRange(t.GetRange(j + 2, e - j - 2))
+            q.AddRange(t.GetRange(j + 2, e - j - 2)) : exprs.AddRange(t.GetRange(j + 2, e - j - 2))
             j = e
             If At(t, j).Is(",") AndAlso At(t, j + 1).Kind = "v"c Then j += 1 Else Exit Do
         Loop
         q.AddRange(t.Skip(j))
+        ' SQL Server assigns row by row, so @s = @s + col gathers every row: such a SELECT runs one row at a time
+        If Not q.Any(Function(x) x.KW = "TOP") AndAlso exprs.Any(Function(x) x.Kind = "v"c AndAlso vars.Contains(x.Text, StringComparer.OrdinalIgnoreCase)) Then
+            Dim n = 0
+            Do
+                Dim one = Query(q.Concat(Lex("LIMIT 1 OFFSET " & n)).ToList(), c)
+                If one.Count = 0 Then Exit Do
+                For i = 0 To vars.Count - 1 : Assign(c, vars(i), one(0)(i)) : Next
+                n += 1
+            Loop
+            c.RowCount = n : Return
+        End If
         Dim rows = Query(q, c)
         For Each r In rows
             For i = 0 To vars.Count - 1 : Assign(c, vars(i), r(i)) : Next
