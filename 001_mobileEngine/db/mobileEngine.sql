@@ -896,15 +896,16 @@ BEGIN
   UPDATE mb_Responses SET done = 1 WHERE clientCode = @clientID AND done = 0 AND status <> 'requested' AND status <> 'received'
 END
 GO
--- the integrator passes its clientID in @deviceID, so either matches
 CREATE PROCEDURE mb_logoutDeviceNew @areaCode nvarchar(50), @deviceID nvarchar(200)
 AS
 BEGIN
   SET NOCOUNT ON
-  UPDATE mb_loginTable SET status = 'Closed', logoutTime = getDate(), done = 0
-    WHERE areaID = @areaCode AND logoutTime IS NULL AND (deviceID = @deviceID OR CAST(clientID AS varchar(20)) = @deviceID)
-  UPDATE mb_deviceNumber SET status = 'Closed', done = 0
-    WHERE areaID = @areaCode AND (deviceID = @deviceID OR CAST(clientID AS varchar(20)) = @deviceID)
+  IF EXISTS (SELECT logID FROM mb_loginTable WHERE deviceID = @deviceID AND areaID = @areaCode AND logoutTime IS NULL)
+  BEGIN
+    UPDATE mb_loginTable SET status = 'Closed', logoutTime = getDate(), done = 0
+      WHERE deviceID = @deviceID AND areaID = @areaCode AND logoutTime IS NULL
+    UPDATE mb_deviceNumber SET status = 'Closed', areaID = NULL, done = 0 WHERE deviceID = @deviceID
+  END
 END
 GO
 -- the caller flags the client's rows 'N' first and deletes those left 'N' afterwards, so a plain insert mirrors the listener

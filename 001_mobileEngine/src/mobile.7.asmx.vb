@@ -566,8 +566,9 @@ Partial Public Class mobile
             sqlConn = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString())
             sqlConn.Open()
 
-            Dim SQLString As String = " "
+            Dim SQLString As String = "SELECT docData FROM mb_Documents with(NOLOCK) WHERE docID=@tableID"
             Dim sqlComm As New SqlClient.SqlCommand(SQLString, sqlConn)
+            sqlComm.Parameters.AddWithValue("@tableID", tableID)
             Dim sqlDR As SqlClient.SqlDataReader
 
             sqlDR = sqlComm.ExecuteReader()

@@ -548,10 +548,12 @@ Module TSql
     End Sub
 
     Sub SelectAssign(t As List(Of Tok), c As Ctx)
-        Dim j = 1, vars As New List(Of String), q As New List(Of Tok) From {t(0)}
+        Dim j = 1, vars As New List(Of String), q As New List(Of Tok) From {t(0)}, adds As New HashSet(Of String)
         Do
             vars.Add(t(j).Text)
-            Dim e = j + 2, d = 0
+            Dim s = j + 2, e = j + 2, d = 0
+            ' @v = @v + expr adds expr of each row in turn, as SQL Server does (string aggregation)
+            If At(t, s).Kind = "v"c AndAlso String.Equals(At(t, s).Text, t(j).Text, StringComparison.OrdinalIgnoreCase) AndAlso At(t, s + 1).Is("+") Then adds.Add(t(j).Text) : s += 2 : e = s
             While e < t.Count
                 If t(e).Is("(") Then d += 1
                 If t(e).Is(")") Then d -= 1
@@ -559,14 +561,19 @@ Module TSql
                 e += 1
             End While
             If q.Count > 1 Then q.Add(New Tok("p"c, ","))
-            q.AddRange(t.GetRange(j + 2, e - j - 2))
+            q.AddRange(t.GetRange(s, e - s))
             j = e
             If At(t, j).Is(",") AndAlso At(t, j + 1).Kind = "v"c Then j += 1 Else Exit Do
         Loop
         q.AddRange(t.Skip(j))
         Dim rows = Query(q, c)
         For Each r In rows
-            For i = 0 To vars.Count - 1 : Assign(c, vars(i), r(i)) : Next
+            For i = 0 To vars.Count - 1
+                Dim v = r(i), cur As Object = Nothing
+                c.Vars.TryGetValue(vars(i), cur)
+                If adds.Contains(vars(i)) Then v = If(IsNul(cur) OrElse IsNul(v), DBNull.Value, If(TypeOf cur Is String OrElse TypeOf v Is String, CStr(cur) & CStr(v), CDbl(cur) + CDbl(v)))
+                Assign(c, vars(i), v)
+            Next
         Next
         c.RowCount = rows.Count
     End Sub
