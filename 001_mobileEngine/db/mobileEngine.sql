@@ -824,11 +824,15 @@ BEGIN
   SET @msgID = scope_identity()
 END
 GO
+-- with a sectionID (DownloadFileSegment) updateFile holds only that section, cut as mb_GetSection cuts it
 CREATE PROCEDURE mb_GetUpdateDetails @deviceID nvarchar(200), @sectionID int = NULL
 AS
 BEGIN
   SET NOCOUNT ON
-  SELECT mb_Updates.*, mb_deviceUpdate.devUpdtID, mb_deviceUpdate.downloadStringLength FROM mb_Updates
+  SELECT mb_Updates.updateID, mb_Updates.updateType,
+    CASE WHEN @sectionID IS NULL THEN mb_Updates.updateFile ELSE SUBSTRING(mb_Updates.updateFile, (@sectionID - 1) * 20000 + 1, 20000) END AS updateFile,
+    mb_Updates.updateFileName, mb_Updates.keyName, mb_Updates.keyValue, mb_Updates.restart, mb_Updates.stringLength,
+    mb_deviceUpdate.devUpdtID, mb_deviceUpdate.downloadStringLength FROM mb_Updates
     INNER JOIN mb_deviceUpdate ON mb_deviceUpdate.updateID = mb_Updates.updateID
     WHERE mb_deviceUpdate.deviceID = @deviceID AND (mb_deviceUpdate.done = 0 OR mb_deviceUpdate.done = 2)
 END
@@ -842,12 +846,13 @@ BEGIN
     WHERE mb_deviceUpdate.deviceID = @deviceID AND mb_Updates.updateID = @updateID
 END
 GO
--- the whole file is one section: the subset has no substring function to cut it
+-- section n (from 1) of the device's first pending update file: characters (n-1)*20000+1 to n*20000,
+-- 20000 being checkForUpdates' batch when downloadBatchSize is not set
 CREATE PROCEDURE mb_GetSection @sectionID nvarchar(20), @deviceID nvarchar(200)
 AS
 BEGIN
   SET NOCOUNT ON
-  SELECT TOP 1 mb_Updates.updateFile FROM mb_Updates INNER JOIN mb_deviceUpdate ON mb_deviceUpdate.updateID = mb_Updates.updateID
+  SELECT TOP 1 SUBSTRING(mb_Updates.updateFile, (CAST(@sectionID AS int) - 1) * 20000 + 1, 20000) FROM mb_Updates INNER JOIN mb_deviceUpdate ON mb_deviceUpdate.updateID = mb_Updates.updateID
     WHERE mb_deviceUpdate.deviceID = @deviceID AND (mb_deviceUpdate.done = 0 OR mb_deviceUpdate.done = 2) ORDER BY mb_deviceUpdate.devUpdtID
 END
 GO

@@ -37,9 +37,8 @@ Partial Public Class mobile
             dt.Columns.AddRange(dcol)
             ds.Tables.Add(dt)
 
-            'encrypt resource file
-            Dim xmlHandler As New xmlHandler
-            xmlHandler.EncryptXML(ds, resourceFile)
+            'write resource file as plain XML, the form in which addResourceToFile, createResourceFileFromDatabase and the form read it
+            ds.WriteXml(resourceFile, XmlWriteMode.WriteSchema)
         Catch ex As Exception
             'log error
             logServerError(ex, 104, Nothing)
@@ -80,9 +79,9 @@ Partial Public Class mobile
                 ds = FillDataSetPlain(resourceFile)
                 Do While rdr.Read
                     Dim dr As DataRow = ds.Tables("string").NewRow
-                    dr.Item("stringID") = rdr.Item("stringID").Value
-                    dr.Item("langID") = rdr.Item("langID").Value
-                    dr.Item("value") = rdr.Item("value").Value
+                    dr.Item("stringID") = rdr.Item("stringID")
+                    dr.Item("langID") = rdr.Item("langID")
+                    dr.Item("value") = rdr.Item("value")
 
                     ds.Tables("string").Rows.Add(dr)
                 Loop

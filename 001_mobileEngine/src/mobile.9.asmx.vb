@@ -199,7 +199,16 @@ Partial Public Class mobile
 
     <WebMethod()> _
     Public Function sendMsgFromWebClient(ByVal userID As Integer, ByVal recip() As String, ByVal clientID As Integer, ByVal msg As String, ByVal parentID As Integer) As boolMessage
-
+        ' Each recipient device gets the message as sendMessage stores it, destination 2 (to the device);
+        ' the answer is that of the last one stored, or of the first that failed
+        Dim result As New boolMessage(False, "No recipient given")
+        If recip IsNot Nothing Then
+            For Each deviceID As String In recip
+                result = sendMessage(deviceID, msg, parentID, "2", userID)
+                If Not result.booleanValue Then Exit For
+            Next
+        End If
+        Return result
     End Function
 
     ' This function will return messages to the Web Client

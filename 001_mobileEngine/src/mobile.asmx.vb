@@ -644,18 +644,14 @@ Partial Public Class mobile
             objxmlout.WriteEndDocument()    'Whole doc
             objxmlout.Flush()
 
-            System.Windows.Forms.Application.DoEvents()
-
             Dim arrImage(CInt(DocMemStr.Length)) As Byte
 
             objxmlout.BaseStream.Position = 0
             DocMemStr.Position = 0
 
-            'Move the contents to a byte array
-            DocMemStr.BeginRead(arrImage, 0, DocMemStr.Length, Nothing, Nothing)
-            System.Windows.Forms.Application.DoEvents()
+            'Move the contents to a byte array (read at once: a web service has no window messages to pump while waiting)
+            DocMemStr.Read(arrImage, 0, DocMemStr.Length)
             System.Threading.Thread.Sleep(100)
-            System.Windows.Forms.Application.DoEvents()
 
             'Clean up
             objxmlout.Close()
