@@ -1046,8 +1046,7 @@ Public Class SimulateLsnService
     End Sub
 
     ''' <summary>
-    ''' Resets the area named in the detail row. clientID is passed as configuration text without
-    ''' conversion.
+    ''' Signs the notification's device out of the area named in the detail row.
     ''' </summary>
     Private Sub resetArea(ByVal notifyID As Integer, ByVal mobileDevice As String)
         Dim baseline As DAL = New DAL
@@ -1064,9 +1063,9 @@ Public Class SimulateLsnService
                     ' Kept before the call so that the error log can name the area.
                     areaCode = drarray(0)("AREACODE").ToString
                     If PubVars.useWebService = False Then
-                        m.ResetArea(drarray(0)("AREACODE").ToString, System.Configuration.ConfigurationManager.AppSettings("clientID").ToString)
+                        m.ResetArea(drarray(0)("AREACODE").ToString, mobileDevice)
                     Else
-                        PubVars.srv.resetArea(drarray(0)("AREACODE").ToString, System.Configuration.ConfigurationManager.AppSettings("clientID").ToString)
+                        PubVars.srv.resetArea(drarray(0)("AREACODE").ToString, mobileDevice)
                     End If
                 End If
             End If
