@@ -66,17 +66,20 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub DespatchBecomesAResponseAndIsLoggedWhileAnOfficerOffDutyFails()
+    Public Sub DespatchBecomesAResponseWithItsProfileAndIsLoggedWhileAnOfficerOffDutyFails()
         Dim device As String = OnDuty()
         Dim offDuty As String = NewDevice()
         Dim detail As String = "<NotifyId>0</NotifyId><OBNumber>{0}</OBNumber><DeviceName>{1}</DeviceName><AlarmType>Burglary</AlarmType><Client>Sample Shop</Client><address>12 Sample Court</address><ResponseInst>Call a keyholder</ResponseInst><Directions>Left at the lights</Directions><Barcode>B1</Barcode><Latitude>-26.1</Latitude><Longitude>28.0</Longitude><password>secret</password><PasswordFalse1>a</PasswordFalse1><PasswordFalse2>b</PasswordFalse2><PasswordFalse3>c</PasswordFalse3><PasswordFalse4>d</PasswordFalse4><PasswordFalse5>e</PasswordFalse5><KEYHOLDERS>&lt;K&gt;&lt;NAME&gt;Jan&lt;/NAME&gt;&lt;/K&gt;&lt;K&gt;&lt;NAME&gt;Mia&lt;/NAME&gt;&lt;/K&gt;</KEYHOLDERS><showpassword>1</showpassword>"
 
+        ListenerScalar("INSERT INTO UserProfile (OBNumber, MobileDevice, AGE, GENDER, PHOTO) VALUES (@p0, @p1, 34, 'F', 'iVBORw0KGgo=')", "OB-" & device, device)
         Notify("DESPATCH", device, "OB-" & device, String.Format(detail, "OB-" & device, device))
         Notify("DESPATCH", offDuty, "OB-" & offDuty, String.Format(detail, "OB-" & offDuty, offDuty))
 
         Assert.Contains("<Status>logged</Status>", ListenerUpdate("<OBNumber>OB-" & device & "</OBNumber>"))
         Assert.Equal("Jan;Mia", Scalar("SELECT keyHolders FROM mb_Responses WHERE listenerID = @p0 AND deviceID = @p1", "OB-" & device, device))
         Assert.Contains("<Status>failed</Status>", ListenerUpdate("<OBNumber>OB-" & offDuty & "</OBNumber>"))
+        ' The profile always goes through the web service, to the site that .ci/run serves
+        Assert.Equal("34", WaitFor(Function() Scalar("SELECT Age FROM mb_UserProfile WHERE OBnumber = @p0 AND deviceID = @p1", "OB-" & device, device)))
     End Sub
 
     <Fact>
