@@ -48,10 +48,10 @@ Public Class ServiceTests
         Return WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateDoc LIKE @p0", "%" & text & "%"))
     End Function
 
-    Private Shared Function OnDuty(Optional ByVal userID As String = "CPTR6") As String
+    ''' <summary>A device of client 1 signed on with an open login.</summary>
+    Private Shared Function SignedOn() As String
         Dim device As String = NewDevice()
-        Scalar("INSERT INTO mb_deviceNumber (deviceID, clientID, IPaddress, status, done) VALUES (@p0, 1, '127.0.0.1', 'Open', 1)", device)
-        Scalar("INSERT INTO mb_loginTable (deviceID, userID, clientID, areaID, vehicleID, status, loginTime, done) VALUES (@p0, @p1, 1, 'A1', 'V1', 'Open', getDate(), 1)", device, userID)
+        SignOn(device, 1)
         Return device
     End Function
 
@@ -67,7 +67,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub DespatchBecomesAResponseWithItsProfileAndIsLoggedWhileAnOfficerOffDutyFails()
-        Dim device As String = OnDuty()
+        Dim device As String = SignedOn()
         Dim offDuty As String = NewDevice()
         Dim detail As String = "<NotifyId>0</NotifyId><OBNumber>{0}</OBNumber><DeviceName>{1}</DeviceName><AlarmType>Burglary</AlarmType><Client>Sample Shop</Client><address>12 Sample Court</address><ResponseInst>Call a keyholder</ResponseInst><Directions>Left at the lights</Directions><Barcode>B1</Barcode><Latitude>-26.1</Latitude><Longitude>28.0</Longitude><password>secret</password><PasswordFalse1>a</PasswordFalse1><PasswordFalse2>b</PasswordFalse2><PasswordFalse3>c</PasswordFalse3><PasswordFalse4>d</PasswordFalse4><PasswordFalse5>e</PasswordFalse5><KEYHOLDERS>&lt;K&gt;&lt;NAME&gt;Jan&lt;/NAME&gt;&lt;/K&gt;&lt;K&gt;&lt;NAME&gt;Mia&lt;/NAME&gt;&lt;/K&gt;</KEYHOLDERS><showpassword>1</showpassword>"
 
@@ -84,7 +84,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub DespatchCancelReachesTheEngineAndIsLogged()
-        Dim device As String = OnDuty()
+        Dim device As String = SignedOn()
         Scalar("INSERT INTO mb_Responses (listenerID, deviceID, clientCode, userID, status, done, requestTime) VALUES (@p0, @p1, 1, 'CPTR6', 'transmitted', 0, getDate())", "OB-" & device, device)
 
         Notify("DESPCANCEL", device, "OB-" & device, String.Format("<NotifyId>0</NotifyId><OBNumber>OB-{0}</OBNumber><DeviceName>{0}</DeviceName>", device))
@@ -95,7 +95,8 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub TechCallAndTestSignalReachTheEngine()
-        Dim device As String = OnDuty("42")
+        Dim device As String = SignedOn()
+        Scalar("UPDATE mb_loginTable SET userID = '42' WHERE deviceID = @p0", device)
         Notify("TECHCALL", device, "", String.Format("<notifyID>7</notifyID><jobLink>7001</jobLink><deviceName>{0}</deviceName><scheduleDate>2026-12-20 09:00</scheduleDate><Notes>Bring a ladder</Notes><address>3 Test Street</address><FaultType>Siren</FaultType><Latitude>-26.2</Latitude><Longitude>28.1</Longitude><Barcode>B7</Barcode><CustCode>C7</CustCode>", device))
         Notify("TECHTEST", device, "OB-T" & device, String.Format("<deviceName>{0}</deviceName><notifyID>8</notifyID><notifyType>TECHTEST</notifyType><jobLink>8001</jobLink><OBNumber>OB-T{0}</OBNumber><signalTime>2026-12-20 09:05</signalTime><alarmType>Test</alarmType><zone>3</zone><zoneDesc>Front door</zoneDesc><actualInfo>ok</actualInfo><decoder>D1</decoder><transmitter>T1</transmitter>", device))
 
@@ -106,7 +107,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub MessageBreakPanicStatusAndResetReachTheEngine()
-        Dim messaged As String = OnDuty(), onBreak As String = OnDuty(), panicked As String = OnDuty(), held As String = OnDuty(), reset As String = OnDuty()
+        Dim messaged As String = SignedOn(), onBreak As String = SignedOn(), panicked As String = SignedOn(), held As String = SignedOn(), reset As String = SignedOn()
         Scalar("INSERT INTO mb_Breaks (deviceID, userID, areaID, vehicleID, status, requestDate, done) VALUES (@p0, 'CPTR6', 'A1', 'V1', 'requested', getDate(), 1)", onBreak)
         Scalar("INSERT INTO mb_Panic (deviceID, userID, logDate, done) VALUES (@p0, 'CPTR6', getDate(), 1)", panicked)
         Scalar("UPDATE mb_loginTable SET status = 'response' WHERE deviceID = @p0", held)
@@ -126,7 +127,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub UpdateAndPanicPollsWriteTheMainDatabaseEventsToTheListener()
-        Dim device As String = OnDuty()
+        Dim device As String = SignedOn()
         Scalar("INSERT INTO mb_loginTable (deviceID, userID, clientID, areaID, vehicleID, status, loginTime, done) VALUES (@p0, 'CPTR7', 1, 'A2', 'V2', 'Open', getDate(), 0)", device)
         Scalar("INSERT INTO mb_Panic (deviceID, userID, areaID, vehicleID, latitude, longitude, logDate, done) VALUES (@p0, 'CPTR7', 'A2', 'V2', '-26.3', '28.2', getDate(), 0)", device)
 
