@@ -427,6 +427,12 @@ Partial Public Class mobile
                 retrieveIntMsgs = Nothing
             Case "verifyPassword"
                 retrieveIntMsgs = Me.verifyPassword(str(0), str(1), str(2), str(3))
+            Case "getCountries"
+                retrieveIntMsgs = areaMsgs("country", str)
+            Case "getProvinces"
+                retrieveIntMsgs = areaMsgs("province", str)
+            Case "getSuburbs"
+                retrieveIntMsgs = areaMsgs("suburb", str)
             Case Else
                 Dim mg(0) As intMessage
                 mg(0) = New intMessage(0, "Function name was not recognised. Please contact your administrator")
@@ -434,6 +440,19 @@ Partial Public Class mobile
         End Select
     End Function
 #End Region
+
+    'The areas of one category (under the parent area in str(1), if given) as pick-list items of area ID and name;
+    'str(0) is the device whose client's listener holds the areas
+    Private Function areaMsgs(ByVal category As String, ByVal str As String()) As intMessage()
+        Try
+            Dim areas() As Area = getArea(Nothing, If(UBound(str) > 0, str(1), Nothing), category, str(0))
+            If areas Is Nothing Then Return New intMessage() {}
+            Return Array.ConvertAll(areas, Function(a) New intMessage(CInt(a.areaID), a.areaName))
+        Catch ex As Exception
+            Call logServerError(ex, 50204)
+            Return New intMessage() {New intMessage(-1, "Could not retrieve the areas")}
+        End Try
+    End Function
 
     Private Function verifyPassword(ByVal userCode As String, ByVal password As String, ByVal deviceID As String, ByVal panicID As Integer) As intMessage()
         Dim mg(0) As intMessage

@@ -10,8 +10,8 @@ Public Class testInterface
 
         Dim mob As New mobile
 
-        Dim _loginItem As New loginItem
-        If _loginItem.successfulLogin = True Then
+        Dim _loginItem As loginItem = mob.login(TextBox1.Text.Trim, TextBox2.Text.Trim, TextBox22.Text.Trim)
+        If _loginItem.successfulLogin = True AndAlso _loginItem.userFile IsNot Nothing Then
             Dim userFileData() As Byte = _loginItem.userFile
             Dim stream As New MemoryStream(userFileData)
 
@@ -151,9 +151,9 @@ Public Class testInterface
         For iter As Integer = 1 To iNoIterations
             Dim mob As New mobile
 
-            Dim resultBytes() As Byte
+            Dim resultBytes() As Byte = mob.createDataFile("RO", "A")
             Dim outstm As New MemoryStream(resultBytes)
-            Dim fs1 As New FileStream("C:\Development\testing\testFile" & iter & ".txt", FileMode.Create, FileAccess.Write)
+            Dim fs1 As New FileStream(Path.Combine(Path.GetTempPath(), "testFile" & iter & ".txt"), FileMode.Create, FileAccess.Write)
             outstm.WriteTo(fs1)
             fs1.Close()
             fs1.Dispose()
@@ -165,7 +165,7 @@ Public Class testInterface
         For iter As Integer = 1 To iNoIterations
             ' The read-back loop opens the same testFile<n>.txt names, 1 to N, that the first loop
             ' wrote.
-            Dim sr As New StreamReader("C:\Development\testing\testFile" & iter & ".txt")
+            Dim sr As New StreamReader(Path.Combine(Path.GetTempPath(), "testFile" & iter & ".txt"))
 
 
             Dim strLine As String = Nothing
@@ -258,10 +258,12 @@ Public Class testInterface
         Dim booleanMessage As boolMessage
 
         ' insertValues takes its values as a string array in fixed positions.
-        Dim row(2) As String
+        Dim row(4) As String
         row(0) = "827398729384"
-        row(1) = "2"
+        row(1) = ComboBox3.SelectedItem.intValue
         row(2) = "9"
+        row(3) = "1"
+        row(4) = "1"
         booleanMessage = mob.insertValues("recordArea", row)
         MsgBox(booleanMessage.message)
 
@@ -357,7 +359,7 @@ Public Class testInterface
         Dim base64 As String = Convert.ToBase64String(imageData)
         Dim imgType As String = Path.GetExtension(TextBox14.Text.Trim)
 
-        Dim queueResponse As boolMessage
+        Dim queueResponse As intMessage = mob.queueEmail(1, Nothing, "", base64, TextBox12.Text.Trim, imgType, "")
 
         MsgBox(queueResponse.message)
     End Sub
@@ -367,12 +369,17 @@ Public Class testInterface
         MsgBox(mob.sendEmail(CInt(TextBox15.Text.Trim), 3).message)
 
     End Sub
+    Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
+        Dim mob As New mobile
+        MsgBox(mob.logSimpleResponseCall(CInt(TextBox16.Text.Trim), "", "50006F0063006B0065007400500043000000-4D534D37585858383737453630383900", "", TextBox20.Text.Trim, TextBox18.Text.Trim, TextBox19.Text.Trim, "", "0", "0", "", {""}, {""}).message)
+    End Sub
     Private Sub Button14_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button14.Click
 
         Dim mob As New mobile
         Dim response As boolMessage
 
         If RadioButton1.Checked = True Then
+            response = mob.sendMsgToDevice("50006F0063006B0065007400500043000000-4D534D37585858383737453630383900", "<INSTRUCTION><RESPONSE>" & TextBox20.Text.Trim)
             MsgBox(response.message)
         ElseIf RadioButton2.Checked = True Then
 
@@ -415,13 +422,13 @@ Public Class testInterface
     Private Sub Button18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button18.Click
 
         Dim mob As New mobile
-        mob.createUpdateFile(OpenFileDialog1.FileName, "application", 1, Nothing, Nothing)
+        mob.createUpdateFile(TextBox23.Text.Trim, "application", 1, Nothing, Nothing)
     End Sub
     Private Sub Button19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button19.Click
 
         Dim mob As New mobile
-        mob.fileResponseReport(94740, "<FEEDBACK><ACCESS>NO ACCESS TO BACK</ACCESS><COMMS>none</COMMS><KEYHOLDER>none</KEYHOLDER><PASSWORD>none</PASSWORD><REPORTTEXT>NAP. Slip Number: z513536 " & _
-                                "front check due to structure &back perimeter check due to electric fences</REPORTTEXT><REPORTCODE>93</REPORTCODE></FEEDBACK>", "", "0", "0", "12345")
+        MsgBox(mob.fileResponseReport(94740, "<FEEDBACK><ACCESS>NO ACCESS TO BACK</ACCESS><COMMS>none</COMMS><KEYHOLDER>none</KEYHOLDER><PASSWORD>none</PASSWORD><REPORTTEXT>NAP. Slip Number: z513536 " & _
+                                "front check due to structure &back perimeter check due to electric fences</REPORTTEXT><REPORTCODE>93</REPORTCODE></FEEDBACK>", "", "0", "0", "12345").message)
 
     End Sub
     Private Sub Button20_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button20.Click
@@ -435,17 +442,18 @@ Public Class testInterface
         userData(3) = "E06"
         userData(4) = "R297"
 
-        mob.insertValues("combinedLogin", userData)
+        MsgBox(mob.insertValues("combinedLogin", userData).message)
     End Sub
     Private Sub Button21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button21.Click
         Dim mob As New mobile
+        MsgBox(mob.login_new_1(TextBox1.Text.Trim, TextBox2.Text.Trim, TextBox22.Text.Trim).loginMessage)
 
 
     End Sub
     Private Sub Button22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button22.Click
 
         Dim mob As New mobile
-        mob.getDeviceUpdate("001346E604EB010886FF-0AFF01FF9AFF")
+        MsgBox(Join(mob.getDeviceUpdate("001346E604EB010886FF-0AFF01FF9AFF"), vbNewLine))
 
     End Sub
     Private Sub Button23_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button23.Click
