@@ -5,12 +5,11 @@ Module settings
 
 
     ''' <summary>
-    ''' CodeBase is a URI, so the directory comes back with a "file:\" prefix. The Replace strips it
-    ''' to leave a local path.
+    ''' CodeBase is a URI; its local path gives the folder of the program.
     ''' </summary>
-    Private configFile As String = Replace(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString) & "\config.ini", "file:\", Nothing)
-    Private errorLog As String = Replace(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString) & "\errorLog.xml", "file:\", Nothing)
-    Private historyLog As String = Replace(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString) & "\historyLog.xml", "file:\", Nothing)
+    Private configFile As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "config.ini")
+    Private errorLog As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "errorLog.xml")
+    Private historyLog As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "historyLog.xml")
 
     ''' <summary>
     ''' This flag gates both recordEvent and textFiles.writeToLog. Nothing is logged until it is set
@@ -47,7 +46,7 @@ Module settings
         Dim tmp As Integer = 0
 
         Try
-            dt = FillDataSet(configFile)
+            dt = FillDataSet(historyLog)
             Dim rows() As DataRow
             Dim filterArg As String = fieldName & " ASC"
             ' A Nothing filter selects every current row, and deleted rows are left out.
@@ -204,9 +203,6 @@ Module settings
     End Sub
 
     Private Sub createHistoryLog()
-        Dim sw As New IO.StreamWriter(errorHandler.errorFile, False)
-        sw.Write("")
-        sw.Close()
         'create the history log file
         Dim xmlWrt As New XmlTextWriter(historyLog, System.Text.Encoding.UTF8)
         xmlWrt.Formatting = Formatting.Indented

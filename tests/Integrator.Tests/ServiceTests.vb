@@ -132,6 +132,8 @@ Public Class ServiceTests
         Scalar("INSERT INTO mb_Panic (deviceID, userID, areaID, vehicleID, latitude, longitude, logDate, done) VALUES (@p0, 'CPTR7', 'A2', 'V2', '-26.3', '28.2', getDate(), 0)", device)
 
         Assert.NotNull(WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateType = 'LOGIN' AND MobileDevice = @p0", device)))
+        ' logger is on in the service's configuration, so the login is also in its history log
+        Assert.Contains("Log: login recorded by userID CPTR7", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "historyLog.xml")))
         Assert.Contains("<STATUS>new</STATUS>", WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateType = 'PANIC' AND MobileDevice = @p0", device)))
     End Sub
 End Class
