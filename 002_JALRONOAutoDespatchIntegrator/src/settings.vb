@@ -7,7 +7,6 @@ Module settings
     ''' <summary>
     ''' CodeBase is a URI; its local path gives the folder of the program.
     ''' </summary>
-    Private configFile As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "config.ini")
     Private errorLog As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "errorLog.xml")
     Private historyLog As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath), "historyLog.xml")
 
