@@ -1064,7 +1064,7 @@ BEGIN
   END
   IF @action = 'decline'
   BEGIN
-    UPDATE mb_Responses SET status = 'declined', report = @report, endTime = getDate(), done = 0 WHERE responseID = @responseID
+    UPDATE mb_Responses SET status = 'declined', report = @report, startTime = getDate(), endTime = getDate(), done = 0 WHERE responseID = @responseID
     UPDATE mb_loginTable SET status = 'Open' WHERE deviceID = @deviceID AND logoutTime IS NULL AND status = 'response'
     SET @retStr = 'The response was declined'
     RETURN
@@ -1090,7 +1090,7 @@ BEGIN
   END
   IF @action = 'decline'
   BEGIN
-    UPDATE mb_ResponsesFindU SET status = 'declined', report = @report, endTime = getDate(), done = 0 WHERE responseID = @responseID
+    UPDATE mb_ResponsesFindU SET status = 'declined', report = @report, startTime = getDate(), endTime = getDate(), done = 0 WHERE responseID = @responseID
     UPDATE mb_loginTable SET status = 'Open' WHERE deviceID = @deviceID AND logoutTime IS NULL AND status = 'response'
     SET @retStr = 'The response was declined'
     RETURN

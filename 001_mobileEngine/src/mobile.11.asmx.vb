@@ -601,7 +601,7 @@ Partial Public Class mobile
                     readerGetOverDueBreaks = sqlCommGetOverDueBreaks.ExecuteReader()
                     If readerGetOverDueBreaks.HasRows Then
                         While readerGetOverDueBreaks.Read
-                            Dim ss As String() = {assignValue(readerGetOverDueBreaks, "breakID"), assignValue(readerGetOverDueBreaks, "vehicleID"), assignValue(readerGetOverDueBreaks, "deviceID"), assignValue(readerGetOverDueBreaks, "userID"), assignValue(readerGetOverDueBreaks, "deviceID"), Nothing}
+                            Dim ss As String() = {assignValue(readerGetOverDueBreaks, "breakID"), assignValue(readerGetOverDueBreaks, "vehicleID"), assignValue(readerGetOverDueBreaks, "areaID"), assignValue(readerGetOverDueBreaks, "userID"), assignValue(readerGetOverDueBreaks, "deviceID"), Nothing}
                             If Not IsDBNull(readerGetOverDueBreaks("authorisedEnd")) Then
                                 ss(5) = formatDate(readerGetOverDueBreaks("authorisedEnd"))
                             End If

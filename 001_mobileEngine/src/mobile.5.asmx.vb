@@ -83,7 +83,7 @@ Partial Public Class mobile
 
                             If myDRte.HasRows Then
                                 myDRte.Read()
-                                reportMsg = Replace(reportMsg, "<REPORTTEXT>" & reportText & "</REPORTTEXT>", "<REPORTTEXT>" & myDRte("reportText") & "</REPORTTEXT>")
+                                reportMsg = Replace(reportMsg, "<REPORTCODE>" & reportCode & "</REPORTCODE>", "<REPORTCODE>" & myDRte("reportCode") & "</REPORTCODE>")
                             End If
                             com2.Dispose()
                             myDRte.Close()

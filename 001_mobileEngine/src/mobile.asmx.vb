@@ -644,7 +644,7 @@ Partial Public Class mobile
             objxmlout.WriteEndDocument()    'Whole doc
             objxmlout.Flush()
 
-            Dim arrImage(CInt(DocMemStr.Length)) As Byte
+            Dim arrImage(CInt(DocMemStr.Length) - 1) As Byte
 
             objxmlout.BaseStream.Position = 0
             DocMemStr.Position = 0

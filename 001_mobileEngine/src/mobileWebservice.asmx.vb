@@ -74,9 +74,9 @@ Partial Public Class mobile
 
                 ' Buffer to store the response bytes.
                 Dim bytesToRead As [Byte]() = New [Byte](client.ReceiveBufferSize) {}
-                networkStream.Read(bytesToRead, 0, Convert.ToInt32(client.ReceiveBufferSize))
+                Dim bytesRead As Integer = networkStream.Read(bytesToRead, 0, Convert.ToInt32(client.ReceiveBufferSize))
                 ' Return the response message
-                Return New boolMessage(True, Encoding.ASCII.GetString(bytesToRead))
+                Return New boolMessage(True, Encoding.ASCII.GetString(bytesToRead, 0, bytesRead))
             Else
                 If Not networkStream.CanRead Then
                     client.Close()

@@ -15,7 +15,8 @@ Public Class BreakTests
         Assert.Equal("On Break", Scalar("SELECT status FROM mb_loginTable WHERE deviceID=@p0", device))
         Assert.Equal({"<msg><dvc>" & device & "</dvc><cmd>9</cmd><content>" & breakID & "|-1|Lunch|0.00</content></msg>"}, m.getDeviceUpdate(device))
         Threading.Thread.Sleep(1100)
-        Assert.Equal("overdue", Assert.Single(Items(m.getUpdate(client, Nothing), "break", breakID)).status)
+        Dim overdue As communication = Assert.Single(Items(m.getUpdate(client, Nothing), "break", breakID))
+        Assert.Equal({"overdue", "A1"}, {overdue.status, overdue.values(2)})
         Assert.Empty(Items(m.getUpdate(client, Nothing), "break", breakID))
 
         Assert.Equal("Your break end was recorded successfully", Assert.Single(m.retrieveIntMsgs("requestBreak", {device, "end", CStr(breakID)})).message)

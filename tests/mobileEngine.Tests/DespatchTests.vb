@@ -114,18 +114,21 @@ Public Class DespatchTests
         Dim m As New mobile
         Dim device As String = NewDevice()
         Dim client As Integer = NewClient()
+        SeedReports(client)
         SignOn(device, client)
         Despatch(m, client, "OB-" & device, device)
         Dim id As Integer = Scalar("SELECT responseID FROM mb_Responses WHERE deviceID=@p0", device)
 
         Assert.Equal("The response was declined", m.respondToCall(id, device, "V1", "officer|Vehicle broken", "decline").message)
-        Assert.Equal("Vehicle broken", Assert.Single(Items(m.getUpdate(client, Nothing), "response", id)).values(10))
+        Dim declined As communication = Assert.Single(Items(m.getUpdate(client, Nothing), "response", id))
+        Assert.Equal("Vehicle broken", declined.values(10))
+        Assert.NotNull(declined.values(6))
         Assert.Equal("Successfully recorded reason", m.fileReasonForDecline(id, "Flat tyre", "1", "2").message)
         Assert.Equal("Flat tyre", Assert.Single(Items(m.getUpdate(client, Nothing), "response", id)).values(10))
 
-        Assert.True(m.fileResponseReport(id, Report(0, "none", "wrong"), "", "1", "2", "").booleanValue)
+        Assert.True(m.fileResponseReport(id, Report(0, "Gate open", "wrong"), "", "1", "2", "").booleanValue)
         Dim row As DataRow = Rows("SELECT status, report FROM mb_Responses WHERE responseID=@p0", id).Rows(0)
-        Assert.Equal({"declined", "<REPORT><REPORTCODE>0</REPORTCODE><REPORTTEXT>none</REPORTTEXT><PASSWORD>INCORRECT</PASSWORD></REPORT>"}, {CStr(row(0)), CStr(row(1))})
+        Assert.Equal({"declined", "<REPORT><REPORTCODE>S01</REPORTCODE><REPORTTEXT>Gate open</REPORTTEXT><PASSWORD>INCORRECT</PASSWORD></REPORT>"}, {CStr(row(0)), CStr(row(1))})
         Assert.Equal({"PASI", "CLS"}, Events(id, "ADRES"))
         Assert.Equal(-1, m.respondToCall(-7, device, "V1", "officer", "accept").intValue)
     End Sub

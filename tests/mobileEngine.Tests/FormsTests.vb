@@ -4,7 +4,7 @@ Imports System.Xml
 Public Class FormsTests
     Private Shared Function Forms(ByVal bytes As Byte()) As XmlDocument
         Dim doc As New XmlDocument
-        doc.LoadXml(Encoding.UTF8.GetString(bytes).TrimStart(ChrW(&HFEFF)).TrimEnd(ChrW(0)))
+        doc.Load(New MemoryStream(bytes))
         Return doc
     End Function
 
@@ -19,7 +19,9 @@ Public Class FormsTests
         Scalar("INSERT INTO mb_Controls (controlID, controlType, controlName, defaultX) VALUES (@p0, 'button', 'ok', 5); INSERT INTO mb_Controls (controlID, controlType, controlName) VALUES (@p0 + 1, 'text', 'notes')", id)
         Scalar("INSERT INTO mb_ActivityControls (activityID, controlID, ActionSequence) VALUES (@p0 + 1, @p0, 2); INSERT INTO mb_ActivityControls (activityID, controlID, ActionSequence) VALUES (@p0 + 1, @p0 + 1, 1)", id)
 
-        Dim doc As XmlDocument = Forms(m.createDataFile(userType, "A"))
+        Dim bytes As Byte() = m.createDataFile(userType, "A")
+        Assert.EndsWith("</Forms>", Encoding.UTF8.GetString(bytes), StringComparison.Ordinal)
+        Dim doc As XmlDocument = Forms(bytes)
 
         Assert.Equal({"Arrive", "Report"}, doc.SelectNodes("/Forms/Form/formName").Cast(Of XmlNode).Select(Function(n) n.InnerText).ToArray())
         Assert.Equal({"notes", "ok"}, doc.SelectNodes("/Forms/Controls/controlName").Cast(Of XmlNode).Select(Function(n) n.InnerText).ToArray())

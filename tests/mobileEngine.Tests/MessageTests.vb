@@ -31,7 +31,7 @@ Public Class MessageTests
                                                    End Function)
             Dim result As boolMessage = m.sendMsgToDevice(device, "Call control")
             Assert.True(result.booleanValue)
-            Assert.Equal("ACK", result.message.TrimEnd(ChrW(0)))
+            Assert.Equal("ACK", result.message)
             Assert.Equal("Call control<EOF>", handset.Result)
         Finally
             listener.Stop()
