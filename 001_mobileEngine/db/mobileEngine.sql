@@ -824,14 +824,11 @@ BEGIN
   SET @msgID = scope_identity()
 END
 GO
--- with a sectionID (DownloadFileSegment) updateFile holds only that section, cut as mb_GetSection cuts it
-CREATE PROCEDURE mb_GetUpdateDetails @deviceID nvarchar(200), @sectionID int = NULL
+CREATE PROCEDURE mb_GetUpdateDetails @deviceID nvarchar(200)
 AS
 BEGIN
   SET NOCOUNT ON
-  SELECT mb_Updates.updateID, mb_Updates.updateType,
-    CASE WHEN @sectionID IS NULL THEN mb_Updates.updateFile ELSE SUBSTRING(mb_Updates.updateFile, (@sectionID - 1) * 20000 + 1, 20000) END AS updateFile,
-    mb_Updates.updateFileName, mb_Updates.keyName, mb_Updates.keyValue, mb_Updates.restart, mb_Updates.stringLength,
+  SELECT mb_Updates.updateID, mb_Updates.updateType, mb_Updates.updateFile, mb_Updates.updateFileName, mb_Updates.keyName, mb_Updates.keyValue, mb_Updates.restart, mb_Updates.stringLength,
     mb_deviceUpdate.devUpdtID, mb_deviceUpdate.downloadStringLength FROM mb_Updates
     INNER JOIN mb_deviceUpdate ON mb_deviceUpdate.updateID = mb_Updates.updateID
     WHERE mb_deviceUpdate.deviceID = @deviceID AND (mb_deviceUpdate.done = 0 OR mb_deviceUpdate.done = 2)

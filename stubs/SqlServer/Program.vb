@@ -4,7 +4,7 @@
 ' Start:  dotnet run --project stubs/SqlServer -- PORT DATADIR [DB=script.sql | script.sql] ...
 '   DATADIR holds one SQLite file per database name (NAME.db, lower case); old *.db files there are deleted at start.
 '   Each script runs once at start, split on lines that read GO, in database DB (written DB=path), or, with no
-'   "DB=", in the database named after the file (mobileEngine.sql -> mobileEngine); "USE name" in a script switches.
+'   "DB=", in the database named after the file (mobileEngine.sql -> mobileEngine).
 '   CREATE TABLE becomes a SQLite table; CREATE PROCEDURE is kept and interpreted when it is called.
 ' The database of a connection is the one named in its login (Database=...); it is created empty when unknown.
 
@@ -173,22 +173,13 @@ Module Program
         Dim t = r.ReadByte(), n = 0
         a.TdsType = t
         Select Case t
-            Case &H30, &H32 : n = 1
-            Case &H34 : n = 2
-            Case &H38, &H3B, &H3A, &H7A : n = 4
-            Case &H3E, &H3D, &H3C, &H7F : n = 8
-            Case &H1F : n = -1
-            Case &H26, &H68, &H6D, &H6F, &H6E, &H24 : a.Size = r.ReadByte() : n = r.ReadByte() : If n = 0 Then n = -1
-            Case &H6A, &H6C : r.ReadByte() : r.ReadByte() : a.Scale = r.ReadByte() : n = r.ReadByte() : If n = 0 Then n = -1
-            Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD
+            Case &H26, &H68, &H6D, &H6F : a.Size = r.ReadByte() : n = r.ReadByte() : If n = 0 Then n = -1
+            Case &H6C : r.ReadByte() : r.ReadByte() : a.Scale = r.ReadByte() : n = r.ReadByte() : If n = 0 Then n = -1
+            Case &HA7, &HAF, &HE7, &HEF, &HA5
                 Dim max = r.ReadUInt16()
-                If t <> &HA5 AndAlso t <> &HAD Then r.ReadBytes(5)
+                If t <> &HA5 Then r.ReadBytes(5)
                 If max = &HFFFF Then Return Plp(r, t)
                 n = r.ReadUInt16() : If n = &HFFFF Then n = -1
-            Case &H23, &H63, &H22
-                r.ReadInt32()
-                If t <> &H22 Then r.ReadBytes(5)
-                n = r.ReadInt32()
             Case Else : Throw New SqlErr(8016, "Unsupported parameter type 0x" & t.ToString("X2") & ".")
         End Select
         If n < 0 Then Return DBNull.Value
@@ -210,24 +201,21 @@ Module Program
     Function Decode(t As Byte, b As Byte(), scale As Byte) As Object
         Dim n = b.Length
         Select Case t
-            Case &H30, &H34, &H38, &H7F, &H26
+            Case &H26
                 Return If(n = 1, CLng(b(0)), If(n = 2, CLng(BitConverter.ToInt16(b, 0)), If(n = 4, CLng(BitConverter.ToInt32(b, 0)), BitConverter.ToInt64(b, 0))))
-            Case &H32, &H68 : Return If(b(0) <> 0, 1L, 0L)
-            Case &H3B, &H3E, &H6D : Return If(n = 4, CDbl(BitConverter.ToSingle(b, 0)), BitConverter.ToDouble(b, 0))
-            Case &H3D, &H6F, &H3A
+            Case &H68 : Return If(b(0) <> 0, 1L, 0L)
+            Case &H6D : Return If(n = 4, CDbl(BitConverter.ToSingle(b, 0)), BitConverter.ToDouble(b, 0))
+            Case &H6F
                 Dim dt = If(n = 4, New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(b, 0)).AddMinutes(BitConverter.ToUInt16(b, 2)),
                             New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b, 0)).AddMilliseconds(Math.Round(BitConverter.ToInt32(b, 4) / 0.3)))
                 Return dt.ToString(DtFmt)
-            Case &H6A, &H6C
+            Case &H6C
                 Dim m = New Numerics.BigInteger(b.Skip(1).Concat({CByte(0)}).ToArray())
                 Return If(b(0) = 1, 1, -1) * CDbl(m) / Math.Pow(10, scale)
-            Case &H3C, &H6E, &H7A
-                Return If(n = 4, BitConverter.ToInt32(b, 0), (CLng(BitConverter.ToInt32(b, 0)) << 32) Or BitConverter.ToUInt32(b, 4)) / 10000.0
-            Case &HE7, &H63 : Return Encoding.Unicode.GetString(b)
+            Case &HE7 : Return Encoding.Unicode.GetString(b)
             Case &HEF : Return Encoding.Unicode.GetString(b).TrimEnd(" "c)
-            Case &HA7, &H23 : Return Encoding.Latin1.GetString(b)
+            Case &HA7 : Return Encoding.Latin1.GetString(b)
             Case &HAF : Return Encoding.Latin1.GetString(b).TrimEnd(" "c)
-            Case &H24 : Return New Guid(b).ToString().ToUpperInvariant()
         End Select
         Return b
     End Function
@@ -265,7 +253,7 @@ Class TdsOut
     End Sub
     Sub Fail(ex As Exception)
         Dim e = TryCast(ex, SqlErr), m = ex.Message
-        If e IsNot Nothing Then Msg(&HAA, e.Num, e.Cls, m) : Return
+        If e IsNot Nothing Then Msg(&HAA, e.Num, 16, m) : Return
         Dim x = Regex.Match(m, "no such (table|column): ([\w.]+)")
         If x.Success Then
             Msg(&HAA, If(x.Groups(1).Value = "table", 208, 207), 16, If(x.Groups(1).Value = "table", "Invalid object name '", "Invalid column name '") & x.Groups(2).Value & "'.")
@@ -280,17 +268,9 @@ Class TdsOut
     End Sub
     Sub RetValue(ord As Integer, a As Arg)
         Dim v = a.Value, c As ColT
-        Select Case a.TdsType
-            Case &H26 : c = New ColT(&H26, If(a.Size = 0, 4, a.Size))
-            Case &H30, &H34, &H38, &H7F : c = New ColT(&H26, If(a.TdsType = &H30, 1, If(a.TdsType = &H34, 2, If(a.TdsType = &H38, 4, 8))))
-            Case &H32, &H68 : c = New ColT(&H68, 1)
-            Case &H3B, &H3E, &H6D : c = New ColT(&H6D, 8)
-            Case &H6A, &H6C, &H3C, &H6E, &H7A : c = New ColT(&H6C, 17, If(a.TdsType = &H6A OrElse a.TdsType = &H6C, a.Scale, 4))
-            Case &H3D, &H6F, &H3A : c = New ColT(&H6F, 8)
-            Case &HA5, &HAD, &H22 : c = New ColT(&HA5, -1)
-            Case Else : c = ColFor("", {v})
-        End Select
-        If c.Kind = &H26 OrElse c.Kind = &H6C Then
+        ' the procedures' OUTPUT parameters are int or text
+        If a.TdsType = &H26 Then c = New ColT(&H26, If(a.Size = 0, 4, a.Size)) Else c = ColFor("", {v})
+        If c.Kind = &H26 Then
             Try : Dim tmp = CDec(Lite(v)) : Catch : c = New ColT(&HE7, 8000) : End Try
         End If
         If c.Kind = &HE7 Then c = New ColT(&HE7, If(Convert.ToString(v, CultureInfo.InvariantCulture).Length > 4000, -1, 8000))

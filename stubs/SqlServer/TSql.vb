@@ -1,11 +1,11 @@
 ' Stand-in for Microsoft SQL Server: the T-SQL side. Statements are split and interpreted here (DECLARE, SET,
-' SELECT @x = ..., IF/ELSE, WHILE, BEGIN/END, RETURN, EXEC, RAISERROR, stored procedures with defaults and OUTPUT),
-' and the rest is rewritten to SQLite: TOP n, WITH(NOLOCK), getDate(), scope_identity()/@@IDENTITY, CAST, CONVERT,
-' ISNULL, LEN, DATEADD/DATEDIFF, LEFT/RIGHT/SUBSTRING/CHARINDEX, '+' on strings, [names], N'..', @variables.
+' SELECT @x = ..., IF/ELSE, BEGIN/END, RETURN, stored procedures with defaults and OUTPUT), and the rest is
+' rewritten to SQLite: TOP n, WITH(NOLOCK), getDate(), scope_identity(), CAST, CONVERT, ISNULL, DATEADD/DATEDIFF,
+' SUBSTRING, '+' on strings, [names], N'..', @variables.
 ' Text compares case-insensitively (NOCASE); datetimes are stored as text 'yyyy-MM-dd HH:mm:ss.fff', local time.
 
 Class Tok
-    Public Kind As Char, Text As String ' w word, q [quoted], v @var, s 'string', n number, x 0xhex, p punctuation
+    Public Kind As Char, Text As String ' w word, q [quoted], v @var, s 'string', n number, p punctuation
     Sub New(k As Char, t As String)
         Kind = k : Text = t
     End Sub
@@ -19,9 +19,9 @@ End Class
 
 Class SqlErr
     Inherits Exception
-    Public Num As Integer, Cls As Byte
-    Sub New(n As Integer, m As String, Optional c As Byte = 16)
-        MyBase.New(m) : Num = n : Cls = c
+    Public Num As Integer
+    Sub New(n As Integer, m As String)
+        MyBase.New(m) : Num = n
     End Sub
 End Class
 
@@ -43,11 +43,11 @@ Class Proc
 End Class
 
 Class Arg
-    Public Name As String = "", Value As Object, IsOut As Boolean, TdsType As Byte, Size As Integer, Scale As Byte, OutVar As String
+    Public Name As String = "", Value As Object, IsOut As Boolean, TdsType As Byte, Size As Integer, Scale As Byte
 End Class
 
 Class Ctx
-    Public Db As Db, Out As TdsOut, InProc As Boolean, NoCount As Boolean, RowCount As Long
+    Public Db As Db, Out As TdsOut, InProc As Boolean, NoCount As Boolean
     Public Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
     Public Types As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 End Class
@@ -63,13 +63,8 @@ Class Db
             c.CommandText = "PRAGMA synchronous=OFF" : c.ExecuteNonQuery()
         End Using
         Conn.CreateFunction("getdate", Function() Now.ToString(DtFmt))
-        Conn.CreateFunction("newid", Function() Guid.NewGuid().ToString().ToUpperInvariant())
         Conn.CreateFunction(Of Object, Object, Object, Object)("dateadd", AddressOf DateAddF)
         Conn.CreateFunction(Of Object, Object, Object, Object)("datediff", AddressOf DateDiffF)
-        Conn.CreateFunction(Of Object, Object)("len", Function(s) If(IsNul(s), Nothing, CObj(CLng(CStr(s).TrimEnd(" "c).Length))))
-        Conn.CreateFunction(Of Object, Object, Object)("charindex", Function(f, s) If(IsNul(f) OrElse IsNul(s), Nothing, CObj(CLng(CStr(s).IndexOf(CStr(f), StringComparison.OrdinalIgnoreCase) + 1))))
-        Conn.CreateFunction(Of Object, Object, Object)("tleft", Function(s, k) If(IsNul(s) OrElse IsNul(k), Nothing, CObj(Left(CStr(s), CInt(k)))))
-        Conn.CreateFunction(Of Object, Object, Object)("tright", Function(s, k) If(IsNul(s) OrElse IsNul(k), Nothing, CObj(Right(CStr(s), CInt(k)))))
     End Sub
 End Class
 
@@ -80,10 +75,9 @@ Module TSql
     ReadOnly IsoRx As New Regex("^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d(\.\d+)?$")
     ReadOnly DateFmts As String() = {"yyyy-MM-dd HH:mm:ss.FFFFFFF", "yyyy-MM-ddTHH:mm:ss.FFFFFFF", "yyyy-MM-dd", "d MMM yyyy HH:mm:ss",
         "d MMM yyyy H:mm", "d MMM yyyy", "MMM d yyyy h:mm:ss.fff tt", "MMM d yyyy h:mm:ss tt", "MMM d yyyy h:mmtt", "M/d/yyyy h:mm:ss tt", "M/d/yyyy H:mm:ss", "M/d/yyyy"}
-    ReadOnly StmtKw As New HashSet(Of String)({"SELECT", "INSERT", "UPDATE", "DELETE", "DECLARE", "SET", "IF", "BEGIN", "END", "RETURN", "ELSE",
-        "WHILE", "EXEC", "EXECUTE", "PRINT", "RAISERROR", "COMMIT", "ROLLBACK", "CREATE", "DROP", "TRUNCATE", "USE", "ALTER", "BREAK", "GRANT"})
+    ReadOnly StmtKw As New HashSet(Of String)({"SELECT", "INSERT", "UPDATE", "DELETE", "DECLARE", "SET", "IF", "BEGIN", "END", "RETURN", "ELSE", "CREATE"})
     ReadOnly CmpOps As New HashSet(Of String)({"=", "<>", "!=", "<", ">", "<=", ">="})
-    ReadOnly NumFns As New HashSet(Of String)({"LEN", "COUNT", "SUM", "AVG", "CHARINDEX", "DATEDIFF", "ABS", "ROUND", "SCOPE_IDENTITY", "DATEPART", "YEAR", "MONTH", "DAY", "FLOOR", "CEILING"})
+    ReadOnly NumFns As New HashSet(Of String)({"COUNT", "DATEDIFF", "SCOPE_IDENTITY"})
 
     Function IsNul(v As Object) As Boolean
         Return v Is Nothing OrElse TypeOf v Is DBNull
@@ -91,7 +85,7 @@ Module TSql
 
     Function IsCharType(t As String) As Boolean
         t = t.ToLowerInvariant()
-        Return t.Contains("char") OrElse t.Contains("text") OrElse t.Contains("xml")
+        Return t.Contains("char")
     End Function
 
     ' A date written in a form SQL Server (us_english) reads, as 'yyyy-MM-dd HH:mm:ss.fff'; Nothing when it is no date.
@@ -181,10 +175,6 @@ Module TSql
                 j = s.IndexOf(If(ch = "["c, "]"c, """"c), i + 1)
                 If j < 0 Then j = s.Length - 1
                 r.Add(New Tok("q"c, s.Substring(i + 1, j - i - 1))) : j += 1
-            ElseIf ch = "0"c AndAlso (nx = "x"c OrElse nx = "X"c) Then
-                j = i + 2
-                While j < s.Length AndAlso Uri.IsHexDigit(s(j)) : j += 1 : End While
-                r.Add(New Tok("x"c, s.Substring(i + 2, j - i - 2)))
             ElseIf Char.IsDigit(ch) OrElse (ch = "."c AndAlso Char.IsDigit(nx)) Then
                 While j < s.Length AndAlso (Char.IsDigit(s(j)) OrElse s(j) = "."c) : j += 1 : End While
                 r.Add(New Tok("n"c, s.Substring(i, j - i)))
@@ -193,7 +183,7 @@ Module TSql
                 r.Add(New Tok(If(ch = "@"c, "v"c, "w"c), s.Substring(i, j - i)))
             Else
                 Dim two = ch & nx
-                If {"<>", "!=", ">=", "<=", "+=", "-="}.Contains(two) Then j = i + 2
+                If {"<>", "!=", ">=", "<="}.Contains(two) Then j = i + 2
                 r.Add(New Tok("p"c, s.Substring(i, j - i)))
             End If
             i = j
@@ -246,7 +236,7 @@ Module TSql
 
     ' ---- statements ----
     Function StmtEnd(t As List(Of Tok), i As Integer) As Integer
-        Dim kind = t(i).KW, d = 0, cased = 0, sawSet = False, sawIns = False
+        Dim kind = t(i).KW, d = 0, sawSet = False, sawIns = False
         For j = i + 1 To t.Count - 1
             Dim k = t(j)
             If k.Is("(") Then d += 1
@@ -254,14 +244,8 @@ Module TSql
             If d > 0 OrElse k.Is(")") Then Continue For
             If k.Is(";") Then Return j
             Dim w = k.KW
-            If w = "CASE" Then cased += 1
-            If cased > 0 Then
-                If w = "END" Then cased -= 1
-                Continue For
-            End If
             If w = "VALUES" Then sawIns = True
             If Not StmtKw.Contains(w) Then Continue For
-            If w = "SELECT" AndAlso {"UNION", "ALL", "EXCEPT", "INTERSECT"}.Contains(t(j - 1).KW) Then Continue For
             If w = "SELECT" AndAlso kind = "INSERT" AndAlso Not sawIns Then sawIns = True : Continue For
             If w = "SET" AndAlso kind = "UPDATE" AndAlso Not sawSet Then sawSet = True : Continue For
             Return j
@@ -275,22 +259,18 @@ Module TSql
         Dim w = t(i).KW, s As New St With {.Kind = w}
         Select Case w
             Case "BEGIN"
-                If {"TRAN", "TRANSACTION"}.Contains(At(t, i + 1).KW) Then
-                    i += 2 : If At(t, i).Kind = "w"c AndAlso Not StmtKw.Contains(At(t, i).KW) Then i += 1
-                    s.Kind = "NOOP" : Return s
-                End If
                 i += 1
                 While i < t.Count AndAlso t(i).KW <> "END"
                     Dim x = ParseSt(t, i)
                     If x IsNot Nothing Then s.Body.Add(x)
                 End While
                 i += 1
-            Case "IF", "WHILE"
+            Case "IF"
                 Dim e = StmtEnd(t, i)
                 s.Cond = t.GetRange(i + 1, e - i - 1) : i = e
                 s.A = ParseSt(t, i)
                 While At(t, i).Is(";") : i += 1 : End While
-                If w = "IF" AndAlso At(t, i).KW = "ELSE" Then i += 1 : s.B = ParseSt(t, i)
+                If At(t, i).KW = "ELSE" Then i += 1 : s.B = ParseSt(t, i)
             Case "END", "ELSE"
                 Throw New SqlErr(156, "Incorrect syntax near the keyword '" & w & "'.")
             Case Else
@@ -302,7 +282,7 @@ Module TSql
 
     Sub RunBatch(text As String, c As Ctx)
         Dim t = Lex(text), i = 0
-        If {"CREATE", "ALTER"}.Contains(At(t, 0).KW) AndAlso {"PROC", "PROCEDURE"}.Contains(At(t, If(At(t, 1).KW = "OR", 3, 1)).KW) Then StoreProc(t, c.Db) : Return
+        If At(t, 0).KW = "CREATE" AndAlso At(t, 1).KW = "PROCEDURE" Then StoreProc(t, c.Db) : Return
         Try
             While i < t.Count
                 Dim s = ParseSt(t, i)
@@ -313,25 +293,16 @@ Module TSql
     End Sub
 
     Sub StoreProc(t As List(Of Tok), db As Db)
-        Dim i = If(t(1).KW = "OR", 4, 2), p As New Proc With {.Name = t(i).Text}
-        i += 1
-        While At(t, i).Is(".") : p.Name = t(i + 1).Text : i += 2 : End While
-        Dim paren = At(t, i).Is("(")
-        If paren Then i += 1
+        Dim i = 3, p As New Proc With {.Name = t(2).Text}
         While At(t, i).Kind = "v"c
             Dim pp As New PParam With {.Name = t(i).Text}
             i += 1
-            If At(t, i).KW = "AS" Then i += 1
             pp.Type = ReadType(t, i)
             Do
                 If At(t, i).Is("=") Then
-                    Dim s = i + 1
-                    i += If(At(t, s).Is("-"), 3, 2)
-                    pp.Def = t.GetRange(s, i - s)
-                ElseIf {"OUTPUT", "OUT"}.Contains(At(t, i).KW) Then
+                    pp.Def = t.GetRange(i + 1, 1) : i += 2
+                ElseIf At(t, i).KW = "OUTPUT" Then
                     pp.IsOut = True : i += 1
-                ElseIf {"READONLY", "VARYING"}.Contains(At(t, i).KW) Then
-                    i += 1
                 Else
                     Exit Do
                 End If
@@ -339,7 +310,6 @@ Module TSql
             p.Params.Add(pp)
             If At(t, i).Is(",") Then i += 1
         End While
-        If paren AndAlso At(t, i).Is(")") Then i += 1
         While i < t.Count AndAlso t(i).KW <> "AS" : i += 1 : End While
         i += 1
         While i < t.Count
@@ -351,7 +321,6 @@ Module TSql
 
     Function FindProc(db As Db, name As String) As Proc
         Dim p As Proc = Nothing
-        name = name.Split("."c).Last().Trim("["c, "]"c)
         If db.Procs.TryGetValue(name, p) Then Return p
         Throw New SqlErr(2812, "Could not find stored procedure '" & name & "'.")
     End Function
@@ -394,7 +363,7 @@ Module TSql
         Dim n As New Ctx With {.Db = c.Db, .Out = c.Out, .InProc = c.InProc}
         For Each a In args.Skip(2)
             n.Vars(a.Name) = If(TypeOf a.Value Is String, If(NormDate(a.Value), a.Value), a.Value)
-            If {&HA7, &HAF, &HE7, &HEF, &H23, &H63}.Contains(a.TdsType) OrElse (a.TdsType = 0 AndAlso TypeOf a.Value Is String) Then n.Types(a.Name) = "nvarchar"
+            If {&HA7, &HAF, &HE7, &HEF}.Contains(a.TdsType) Then n.Types(a.Name) = "nvarchar"
         Next
         If args.Count > 0 Then RunBatch(CStr(args(0).Value), n)
         For Each a In args
@@ -425,13 +394,13 @@ Module TSql
         If TypeOf v Is String AndAlso CStr(v).Trim() = "" AndAlso Not IsCharType(ty) Then v = If(ty.Contains("date"), "1900-01-01", "0")
         If TypeOf v Is String AndAlso ty = "bit" AndAlso Boolean.TryParse(CStr(v), bv) Then v = If(bv, 1L, 0L)
         Try
-            If IsCharType(ty) OrElse ty.StartsWith("uniq") Then
+            If IsCharType(ty) Then
                 Dim s = If(TypeOf v Is Double, CDbl(v).ToString("R", Inv), Convert.ToString(v, Inv)), m = Regex.Match(ty, "\((\d+)\)")
                 Return If(m.Success, Left(s, CInt(m.Groups(1).Value)), s)
             ElseIf ty.Contains("int") OrElse ty = "bit" Then
                 Dim l = If(TypeOf v Is Long, CLng(v), CLng(Math.Truncate(Convert.ToDouble(v, Inv))))
                 Return If(ty = "bit", If(l <> 0, 1L, 0L), l)
-            ElseIf {"float", "real", "dec", "num", "money", "smallmoney"}.Any(Function(x) ty.StartsWith(x)) Then
+            ElseIf ty.StartsWith("dec") Then
                 Return Convert.ToDouble(v, Inv)
             ElseIf ty.Contains("date") OrElse ty.Contains("time") Then
                 Dim s = NormDate(CStr(v))
@@ -450,15 +419,11 @@ Module TSql
             Case "BEGIN" : For Each x In s.Body : Exec(x, c) : Next
             Case "IF"
                 If Truth(s.Cond, c) Then Exec(s.A, c) Else If s.B IsNot Nothing Then Exec(s.B, c)
-            Case "WHILE"
-                Dim guard = 0
-                While Truth(s.Cond, c) AndAlso guard < 1000000 : Exec(s.A, c) : guard += 1 : End While
             Case "DECLARE"
                 Dim j = 1
                 While j < t.Count
                     Dim v = t(j).Text
                     j += 1
-                    If At(t, j).KW = "AS" Then j += 1
                     Dim ty = ReadType(t, j), val As Object = DBNull.Value
                     If At(t, j).Is("=") Then
                         Dim e = NextComma(t, j + 1)
@@ -469,21 +434,11 @@ Module TSql
                 End While
             Case "SET"
                 If At(t, 1).Kind = "v"c Then
-                    Dim e = t.GetRange(3, t.Count - 3)
-                    If t(2).Text <> "=" Then e.InsertRange(0, {t(1), New Tok("p"c, t(2).Text.Substring(0, 1)), New Tok("p"c, "(")}) : e.Add(New Tok("p"c, ")"))
-                    Assign(c, t(1).Text, Eval(e, c))
+                    Assign(c, t(1).Text, Eval(t.GetRange(3, t.Count - 3), c))
                 ElseIf At(t, 1).KW = "NOCOUNT" Then
                     c.NoCount = At(t, 2).KW = "ON"
                 End If
             Case "RETURN" : Throw New RetEx With {.Val = If(t.Count > 1, CInt(Coerce(Eval(t.GetRange(1, t.Count - 1), c), "int")), 0)}
-            Case "EXEC", "EXECUTE" : DoExec(t, c)
-            Case "RAISERROR"
-                Dim a = t.GetRange(2, Match(t, 1) - 2), e = NextComma(a, 0), m = CStr(Eval(a.GetRange(0, e), c))
-                Dim cls = If(e < a.Count, CByte(Eval(a.GetRange(e + 1, NextComma(a, e + 1) - e - 1), c)), CByte(16))
-                If cls > 10 Then Throw New SqlErr(50000, m, cls)
-                c.Out?.Msg(&HAB, 50000, cls, m)
-            Case "USE" : c.Db = GetDb(t(1).Text)
-            Case "NOOP", "PRINT", "COMMIT", "ROLLBACK", "BREAK", "GRANT", "ALTER"
             Case Else : RunSql(t, c)
         End Select
     End Sub
@@ -501,47 +456,17 @@ Module TSql
         Return CLng(Eval(t, c)) = 1
     End Function
 
-    Sub DoExec(t As List(Of Tok), c As Ctx)
-        Dim j = 1, rc As String = Nothing
-        If At(t, 1).Kind = "v"c AndAlso At(t, 2).Is("=") Then rc = t(1).Text : j = 3
-        Dim name = t(j).Text
-        j += 1
-        While At(t, j).Is(".") : name = t(j + 1).Text : j += 2 : End While
-        Dim args As New List(Of Arg)
-        While j < t.Count
-            Dim e = NextComma(t, j), a As New Arg, seg = t.GetRange(j, e - j)
-            If seg.Count > 2 AndAlso seg(0).Kind = "v"c AndAlso seg(1).Is("=") Then a.Name = seg(0).Text : seg = seg.GetRange(2, seg.Count - 2)
-            If seg.Count > 1 AndAlso {"OUTPUT", "OUT"}.Contains(seg.Last().KW) Then a.IsOut = True : seg.RemoveAt(seg.Count - 1) : a.OutVar = seg(0).Text
-            a.Value = Eval(seg, c)
-            args.Add(a) : j = e + 1
-        End While
-        If name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then ExecSql(args, c) : Return
-        Dim st = CallProc(FindProc(c.Db, name), args, c)
-        If rc IsNot Nothing Then Assign(c, rc, CLng(st))
-        For Each a In args
-            If a.OutVar IsNot Nothing Then Assign(c, a.OutVar, a.Value)
-        Next
-    End Sub
-
     Sub RunSql(t As List(Of Tok), c As Ctx)
         Dim k = t(0).KW, k1 = At(t, 1).KW
         If k = "SELECT" Then t = Prep(t)
         If k = "SELECT" AndAlso At(t, 1).Kind = "v"c AndAlso At(t, 2).Is("=") Then SelectAssign(t, c) : Return
         If k = "CREATE" AndAlso k1 = "TABLE" Then t = CreateTable(t)
-        If k = "CREATE" AndAlso t.Take(4).Any(Function(x) x.KW = "INDEX") Then Return
-        If k = "DROP" AndAlso (k1 = "PROC" OrElse k1 = "PROCEDURE") Then c.Db.Procs.Remove(FindProc(c.Db, t.Last().Text).Name) : Return
-        If k = "DROP" AndAlso k1 = "TABLE" AndAlso At(t, 2).KW <> "IF" Then t.InsertRange(2, Lex("IF EXISTS"))
-        If k = "TRUNCATE" Then t = Lex("DELETE FROM").Concat(t.Skip(2)).ToList()
-        If k = "INSERT" AndAlso k1 <> "INTO" Then t.Insert(1, New Tok("w"c, "INTO"))
-        If k = "DELETE" AndAlso k1 <> "FROM" Then t.Insert(1, New Tok("w"c, "FROM"))
         Dim names As String() = Nothing, decls As String() = Nothing, aff = 0
         Dim rows = Query(t, c, names, decls, aff)
         Dim tok As Byte = If(c.InProc, &HFF, &HFD)
         If names.Length > 0 Then
-            c.RowCount = rows.Count
             If c.Out IsNot Nothing Then c.Out.Rows(names, decls, rows) : c.Out.Done(tok, If(c.NoCount, 1, &H11), &HC1, rows.Count)
         Else
-            c.RowCount = Math.Max(aff, 0)
             Dim dml = {"INSERT", "UPDATE", "DELETE"}.Contains(k)
             c.Out?.Done(tok, If(dml AndAlso Not c.NoCount, &H11, 1), If(k = "INSERT", &HC3, If(k = "DELETE", &HC4, &HC5)), Math.Max(aff, 0))
         End If
@@ -555,7 +480,7 @@ Module TSql
             While e < t.Count
                 If t(e).Is("(") Then d += 1
                 If t(e).Is(")") Then d -= 1
-                If d = 0 AndAlso (t(e).Is(",") OrElse {"FROM", "WHERE", "ORDER", "GROUP", "UNION"}.Contains(t(e).KW)) Then Exit While
+                If d = 0 AndAlso (t(e).Is(",") OrElse {"FROM", "WHERE", "ORDER", "GROUP"}.Contains(t(e).KW)) Then Exit While
                 e += 1
             End While
             If q.Count > 1 Then q.Add(New Tok("p"c, ","))
@@ -573,13 +498,12 @@ Module TSql
                 For i = 0 To vars.Count - 1 : Assign(c, vars(i), one(0)(i)) : Next
                 n += 1
             Loop
-            c.RowCount = n : Return
+            Return
         End If
         Dim rows = Query(q, c)
         For Each r In rows
             For i = 0 To vars.Count - 1 : Assign(c, vars(i), r(i)) : Next
         Next
-        c.RowCount = rows.Count
     End Sub
 
     Function Query(t As List(Of Tok), c As Ctx, Optional ByRef names As String() = Nothing, Optional ByRef decls As String() = Nothing, Optional ByRef aff As Integer = 0) As List(Of Object())
@@ -616,10 +540,7 @@ Module TSql
         While i < e
             Dim n = NextComma(t, i), d = t.GetRange(i, Math.Min(n, e) - i)
             i = n + 1
-            If {"CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK", "INDEX"}.Contains(d(0).KW) Then Continue While
             Dim j = 1, ty = ReadType(d, j).Replace("(", "_").Replace(",", "_").Replace(")", "")
-            If ty = "text" Then ty = "ntext"
-            If ty = "real" OrElse ty.StartsWith("double") Then ty = "float"
             Dim col = """" & d(0).Text & """ "
             If IsCharType(ty) Then StrCols.Add(d(0).Text)
             If d.Any(Function(x) x.KW = "IDENTITY") Then
@@ -630,7 +551,7 @@ Module TSql
                     If d(k).KW = "NOT" AndAlso At(d, k + 1).KW = "NULL" Then col &= " NOT NULL"
                     If d(k).KW = "PRIMARY" Then col &= " PRIMARY KEY"
                     If d(k).KW = "DEFAULT" Then
-                        Dim z = If(At(d, k + 1).Is("("), Match(d, k + 1), If(At(d, k + 1).Is("-"), k + 2, k + 1))
+                        Dim z = Match(d, k + 1)
                         col &= " DEFAULT (" & Emit(d.GetRange(k + 1, z - k), New Ctx(), New HashSet(Of String)) & ")"
                     End If
                 Next
@@ -640,16 +561,13 @@ Module TSql
         Return Lex("CREATE TABLE """ & name & """ (" & String.Join(", ", cols) & ")")
     End Function
 
-    ' Token-list rewrites: table hints, dbo., CONVERT -> CAST, TOP n -> LIMIT n at the end of its SELECT.
+    ' Token-list rewrites: WITH(NOLOCK), CONVERT -> CAST, TOP n -> LIMIT n at the end of its SELECT.
     Function Prep(t As List(Of Tok)) As List(Of Tok)
         Dim r As New List(Of Tok), i = 0
         While i < t.Count
             Dim x = t(i), k = x.KW
-            If k = "WITH" AndAlso At(t, i + 1).Is("(") AndAlso {"NOLOCK", "ROWLOCK", "UPDLOCK", "READPAST", "HOLDLOCK", "READUNCOMMITTED", "TABLOCK"}.Contains(At(t, i + 2).KW) Then
+            If k = "WITH" AndAlso At(t, i + 1).Is("(") AndAlso At(t, i + 2).KW = "NOLOCK" Then
                 i = Match(t, i + 1) + 1 : Continue While
-            End If
-            If k = "NOLOCK" OrElse ((x.Kind = "w"c OrElse x.Kind = "q"c) AndAlso x.Text.Equals("dbo", StringComparison.OrdinalIgnoreCase) AndAlso At(t, i + 1).Is(".")) Then
-                i += If(k = "NOLOCK", 1, 2) : Continue While
             End If
             If k = "CONVERT" AndAlso At(t, i + 1).Is("(") Then
                 Dim e = Match(t, i + 1), a = NextComma(t, i + 2), b = Math.Min(NextComma(t, a + 1), e)
@@ -658,24 +576,16 @@ Module TSql
                 i = e + 1 : Continue While
             End If
             If k = "TOP" Then
-                Dim j = i + 1, n As List(Of Tok)
-                If At(t, j).Is("(") Then
-                    Dim e = Match(t, j)
-                    n = t.GetRange(j + 1, e - j - 1) : j = e + 1
-                Else
-                    n = t.GetRange(j, 1) : j += 1
-                End If
-                Dim m = j, d = 0
+                Dim j = i + 2, n = t(i + 1), m = j, d = 0
                 While m < t.Count
                     If t(m).Is("(") Then d += 1
                     If t(m).Is(")") Then
                         If d = 0 Then Exit While
                         d -= 1
                     End If
-                    If d = 0 AndAlso t(m).KW = "UNION" Then Exit While
                     m += 1
                 End While
-                r.AddRange(Prep(t.GetRange(j, m - j))) : r.Add(New Tok("w"c, "LIMIT")) : r.AddRange(n)
+                r.AddRange(Prep(t.GetRange(j, m - j))) : r.Add(New Tok("w"c, "LIMIT")) : r.Add(n)
                 i = m : Continue While
             End If
             r.Add(x) : i += 1
@@ -718,16 +628,9 @@ Module TSql
             Select Case x.Kind
                 Case "s"c : o = "'" & If(NormDate(x.Text), x.Text).Replace("'", "''") & "'" & If(Cmp(t, i), " COLLATE NOCASE", "")
                 Case "q"c : o = """" & x.Text & """"
-                Case "x"c : o = "X'" & If(x.Text.Length Mod 2 = 1, "0", "") & x.Text & "'"
                 Case "v"c
-                    Select Case x.Text.ToLowerInvariant()
-                        Case "@@identity" : o = "last_insert_rowid()"
-                        Case "@@rowcount" : o = c.RowCount.ToString()
-                        Case "@@error", "@@trancount", "@@nestlevel" : o = "0"
-                        Case Else
-                            o = x.Text.ToLowerInvariant() : used.Add(o)
-                            If Cmp(t, i) Then o &= " COLLATE NOCASE"
-                    End Select
+                    o = x.Text.ToLowerInvariant() : used.Add(o)
+                    If Cmp(t, i) Then o &= " COLLATE NOCASE"
                 Case "w"c
                     If i = unitAt Then
                         o = "'" & x.Text & "'"
@@ -736,14 +639,12 @@ Module TSql
                             Case "ISNULL" : o = "ifnull"
                             Case "SCOPE_IDENTITY" : o = "last_insert_rowid"
                             Case "SUBSTRING" : o = "substr"
-                            Case "LEFT" : o = "tleft"
-                            Case "RIGHT" : o = "tright"
                             Case "DATEADD", "DATEDIFF" : unitAt = i + 2
                             Case "CAST" : casts.Push(depth + 1)
                         End Select
                     ElseIf k = "AS" AndAlso casts.Count > 0 AndAlso casts.Peek() = depth Then
                         Dim ty = At(t, i + 1).Text.ToLowerInvariant()
-                        o = "AS " & If(ty.Contains("date") OrElse ty.Contains("time") OrElse ty.StartsWith("uniq") OrElse IsCharType(ty), "TEXT", If(ty = "bit", "INTEGER", ty))
+                        o = "AS " & If(IsCharType(ty), "TEXT", ty)
                         i += 1
                         If At(t, i + 1).Is("(") Then i = Match(t, i + 1)
                     End If
@@ -770,16 +671,11 @@ Module TSql
             If nn.All(Function(v) TypeOf v Is Long OrElse TypeOf v Is Double) Then Return New ColT(&H6D, 8)
             d = If(nn.All(Function(v) TypeOf v Is Byte()), "varbinary", If(nn.All(Function(v) TypeOf v Is String AndAlso IsoRx.IsMatch(CStr(v))), "datetime", "nvarchar"))
         End If
-        If IsCharType(d) OrElse d.StartsWith("uniq") Then Return New ColT(&HE7, If(d.Contains("text") OrElse d.Contains("max") OrElse maxLen > 4000, -1, 8000))
-        If d.Contains("binary") OrElse d.Contains("image") Then Return New ColT(&HA5, If(d.Contains("image") OrElse d.Contains("max") OrElse maxLen > 8000, -1, 8000))
-        If d.Contains("bigint") Then Return New ColT(&H26, 8)
-        If d.Contains("smallint") Then Return New ColT(&H26, 2)
-        If d.Contains("tinyint") Then Return New ColT(&H26, 1)
+        If IsCharType(d) Then Return New ColT(&HE7, If(d.Contains("max") OrElse maxLen > 4000, -1, 8000))
+        If d.Contains("binary") Then Return New ColT(&HA5, If(d.Contains("max") OrElse maxLen > 8000, -1, 8000))
         If d.Contains("int") Then Return New ColT(&H26, 4)
         If d = "bit" Then Return New ColT(&H68, 1)
-        If d.Contains("date") OrElse d.Contains("time") Then Return New ColT(&H6F, 8)
-        If d.Contains("float") Then Return New ColT(&H6D, 8)
-        If d.Contains("money") Then Return New ColT(&H6C, 17, 4)
+        If d.Contains("date") Then Return New ColT(&H6F, 8)
         Dim m = Regex.Match(d, "^(dec|num)\w*?_\d+_(\d+)$")
         If d.StartsWith("dec") OrElse d.StartsWith("num") Then Return New ColT(&H6C, 17, If(m.Success, CByte(m.Groups(2).Value), 0))
         Return New ColT(&HE7, 8000)

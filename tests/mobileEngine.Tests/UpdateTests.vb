@@ -70,7 +70,6 @@ Public Class UpdateTests
         Assert.Equal(0, m.getSpecificUpdate(device, app).Tables(0).Rows(0)("done"))
         Assert.Equal(data, m.getSection(1, device) & m.getSection(2, device))
         Assert.Equal("", m.getSection(3, device))
-        Assert.Equal(data.Substring(20000), m.DownloadFileSegment(device, 2).Tables(0).Rows(0)("updateFile"))
 
         m.confirmUpdateCompleted(device, app)
         Assert.Equal(1, Scalar("SELECT done FROM mb_deviceUpdate WHERE deviceID=@p0", device))
