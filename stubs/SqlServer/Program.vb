@@ -245,22 +245,22 @@ Class TdsOut
     Sub Done(tok As Byte, status As Integer, cmd As Integer, count As Integer)
         W.Write(tok) : W.Write(CUShort(status)) : W.Write(CUShort(cmd)) : W.Write(CLng(count))
     End Sub
-    Sub Msg(tok As Byte, num As Integer, cls As Byte, m As String)
+    Sub Msg(num As Integer, m As String) ' an error token, class 16
         If m.Length > 2000 Then m = m.Substring(0, 2000)
-        W.Write(tok) : W.Write(CUShort(4 + 1 + 1 + 2 + 2 * m.Length + 1 + 18 + 1 + 4))
-        W.Write(num) : W.Write(CByte(1)) : W.Write(cls) : W.Write(CUShort(m.Length)) : W.Write(Encoding.Unicode.GetBytes(m))
+        W.Write(CByte(&HAA)) : W.Write(CUShort(4 + 1 + 1 + 2 + 2 * m.Length + 1 + 18 + 1 + 4))
+        W.Write(num) : W.Write(CByte(1)) : W.Write(CByte(16)) : W.Write(CUShort(m.Length)) : W.Write(Encoding.Unicode.GetBytes(m))
         BVar("127.0.0.1") : BVar("") : W.Write(1)
     End Sub
     Sub Fail(ex As Exception)
         Dim e = TryCast(ex, SqlErr), m = ex.Message
-        If e IsNot Nothing Then Msg(&HAA, e.Num, 16, m) : Return
+        If e IsNot Nothing Then Msg(e.Num, m) : Return
         Dim x = Regex.Match(m, "no such (table|column): ([\w.]+)")
         If x.Success Then
-            Msg(&HAA, If(x.Groups(1).Value = "table", 208, 207), 16, If(x.Groups(1).Value = "table", "Invalid object name '", "Invalid column name '") & x.Groups(2).Value & "'.")
+            Msg(If(x.Groups(1).Value = "table", 208, 207), If(x.Groups(1).Value = "table", "Invalid object name '", "Invalid column name '") & x.Groups(2).Value & "'.")
         Else
             m = Regex.Replace(m, "^SQLite Error \d+: '(.*)'\.$", "$1", RegexOptions.Singleline)
             x = Regex.Match(m, "near ""(.*)"": syntax error")
-            Msg(&HAA, If(x.Success, 102, 50000), 16, If(x.Success, "Incorrect syntax near '" & x.Groups(1).Value & "'.", m))
+            Msg(If(x.Success, 102, 50000), If(x.Success, "Incorrect syntax near '" & x.Groups(1).Value & "'.", m))
         End If
     End Sub
     Sub RetStatus(v As Integer)

@@ -326,19 +326,11 @@ Module TSql
     End Function
 
     Function CallProc(p As Proc, args As List(Of Arg), c As Ctx) As Integer
-        Dim n As New Ctx With {.Db = c.Db, .Out = c.Out, .InProc = True}, pos = 0
+        Dim n As New Ctx With {.Db = c.Db, .Out = c.Out, .InProc = True}
         Dim bound As New Dictionary(Of Arg, PParam)
-        For Each a In args
-            Dim pp As PParam
-            If a.Name <> "" AndAlso Not a.Name.StartsWith("@") Then a.Name = "@" & a.Name
-            If a.Name <> "" Then
-                pp = p.Params.FirstOrDefault(Function(x) x.Name.Equals(a.Name, StringComparison.OrdinalIgnoreCase))
-                If pp Is Nothing Then Throw New SqlErr(8145, a.Name & " is not a parameter for procedure " & p.Name & ".")
-            Else
-                If pos >= p.Params.Count Then Throw New SqlErr(8144, "Procedure or function " & p.Name & " has too many arguments specified.")
-                pp = p.Params(pos)
-            End If
-            pos += 1
+        For Each a In args ' SqlClient names every RPC parameter, '@' first
+            Dim pp = p.Params.FirstOrDefault(Function(x) x.Name.Equals(a.Name, StringComparison.OrdinalIgnoreCase))
+            If pp Is Nothing Then Throw New SqlErr(8145, a.Name & " is not a parameter for procedure " & p.Name & ".")
             n.Vars(pp.Name) = Coerce(a.Value, pp.Type) : bound(a) = pp
         Next
         For Each pp In p.Params
