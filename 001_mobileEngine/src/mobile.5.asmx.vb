@@ -66,7 +66,7 @@ Partial Public Class mobile
                             If myDRte.HasRows Then
                                 myDRte.Read()
                                 reportMsg = Replace(reportMsg, "<REPORTCODE>" & reportCode & "</REPORTCODE>", "<REPORTCODE>" & myDRte("reportCode") & "</REPORTCODE>")
-                                reportMsg = Replace(reportMsg, "<REPORTTEXT>" & reportText & "</REPORTTEXT>", "<REPORTTEXT>" & myDRte("reportText") & "</REPORTTEXT>")
+                                reportMsg = Replace(reportMsg, "<REPORTTEXT>" & Replace(reportText, "&", "&amp;") & "</REPORTTEXT>", "<REPORTTEXT>" & myDRte("reportText") & "</REPORTTEXT>")
                             End If
                             com2.Dispose()
                             myDRte.Close()

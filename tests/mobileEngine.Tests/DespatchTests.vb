@@ -48,7 +48,7 @@ Public Class DespatchTests
         Dim arrived As communication = Assert.Single(Items(m.getUpdate(client, Nothing), "response", id))
         Assert.Equal({"arrived", "-26.11"}, {arrived.status, arrived.values(7)})
 
-        Assert.Equal("The report was filed successfully", m.fileResponseReport(id, Report(reports + 2, "x", "pw1"), "BC1", "-26.1", "28.0", "1 Main Rd").message)
+        Assert.Equal("The report was filed successfully", m.fileResponseReport(id, Report(reports + 2, "gate & fence checked", "pw1"), "BC1", "-26.1", "28.0", "1 Main Rd").message)
         Dim closed As communication = Assert.Single(Items(m.getUpdate(client, Nothing), "response", id))
         Assert.Equal("closed", closed.status)
         Assert.Equal("<REPORT><REPORTCODE>R02</REPORTCODE><REPORTTEXT>Break in</REPORTTEXT><PASSWORD>CORRECT</PASSWORD></REPORT>", closed.values(10))
