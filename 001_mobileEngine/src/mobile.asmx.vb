@@ -186,6 +186,7 @@ Partial Public Class mobile
                             Catch ex As Exception
                                 Dim tmpmessage As New boolMessage(False, ex.Message)
                                 errorHandler.logServerError(ex, 41)
+                                Return New loginItem(False, "The user was not logged in due to a system error. Please try and login again: " & tmpmessage.message, 0, Nothing, clientID, 0, 1)
                             Finally
 
                                 If IsNothing(sqlCommandSP) = False Then
@@ -353,6 +354,9 @@ Partial Public Class mobile
 
             If sqlread.HasRows Then
                 sqlread.Read()
+                sqlread.Close()
+                sqlCmd.Dispose()
+                mySqlConn.Dispose()
                 Return New boolMessage(False, messages.getMessage(9) & vbNewLine & vbNewLine & "The closest available username is '" & suggestedUsername(usernm) & "'")
             End If
 
@@ -525,9 +529,10 @@ Partial Public Class mobile
             sqlCmd.Dispose()
 
             'Proceed to see if the officer is already logged into a car
-            Dim sqlString2 As String = "SELECT * FROM mb_loginTable with(NOLOCK) WHERE (vehicleID=@vehicleID) AND (clientID=" & clientID & ") AND (status='Open')"
+            Dim sqlString2 As String = "SELECT * FROM mb_loginTable with(NOLOCK) WHERE (vehicleID=@vehicleID) AND (clientID=@clientID) AND (status='Open')"
             Dim sqlCommand2 As New SqlClient.SqlCommand(sqlString2, mySqlConn)
             sqlCommand2.Parameters.AddWithValue("@vehicleID", If(carID, String.Empty))
+            sqlCommand2.Parameters.AddWithValue("@clientID", If(clientID, String.Empty))
             Dim sqlread2 As SqlClient.SqlDataReader = sqlCommand2.ExecuteReader
 
             If sqlread2.HasRows Then
@@ -544,6 +549,8 @@ Partial Public Class mobile
 
             'If the vehicle is not already booked then log into the new vehicle
             If alreadyBooked = True Then
+                mySqlConn.Close()
+                mySqlConn.Dispose()
                 Exit Function
             Else
 
