@@ -48,6 +48,7 @@ Partial Public Class mobile
             ' Code 330 is shared by all the login routines, so the context text is what tells them
             ' apart in the log.
             errorHandler.logServerError(ex, 330, "mobileEngine: CombinedLogin_New; deviceID=" + deviceID + "; AreaID=" + areaID + "; VehicleID=" + vehicleID + "; ClientID=" + CStr(clientID))
+            Return New boolMessage(False, ex.Message)
         Finally
             If Not IsNothing(cmd) Then
                 cmd.Dispose()
@@ -102,6 +103,7 @@ Partial Public Class mobile
 
     Catch ex As Exception
       errorHandler.logServerError(ex, 330, "mobileEngine: CombinedLogin_New; deviceID=" + deviceID + "; AreaID=" + areaID + "; VehicleID=" + vehicleID + "; ClientID=" + CStr(clientID))
+      Return New boolMessage(False, ex.Message)
     Finally
       If Not IsNothing(cmd) Then
         cmd.Dispose()
@@ -501,6 +503,7 @@ Partial Public Class mobile
             Dim SQLString As String
             Dim sqlComm As SqlClient.SqlCommand
             Dim sqlDR As SqlClient.SqlDataReader
+            Dim auditIDs As New ArrayList
             '' get unprocessed records
             SQLString = "Select * from mb_ActivityAudit with(NOLOCK) WHERE (DeviceID=@deviceID) AND (UserID=@userID) AND (vehicleID=@vehicleID) AND (clientID=@clientID) AND (done IS NULL)"
             sqlComm = New SqlClient.SqlCommand(SQLString, sqlConn)
@@ -521,19 +524,7 @@ Partial Public Class mobile
                         reportXML = reportXML + "<Image>" + getImageString(CInt(sqlDR("tableID"))) + "</Image>"
                     End If
                     reportXML = reportXML + " </Item>"
-                    '' update the record as processed
-                    Dim sqlConUpdate As SqlClient.SqlConnection
-                    ' A second connection is opened for each row because sqlDR keeps sqlConn busy
-                    ' until the loop ends. Each audit row is marked done=1 as soon as it is added
-                    ' to the report, before the report itself is inserted.
-                    sqlConUpdate = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString())
-                    sqlConUpdate.Open()
-                    Dim UpdateString As String = "UPDATE mb_ActivityAudit SET done=1 WHERE auditID=@auditID"
-                    Dim sqlCommUpdate As New SqlClient.SqlCommand(UpdateString, sqlConUpdate)
-                    sqlCommUpdate.Parameters.AddWithValue("@auditID", sqlDR("auditID"))
-                    sqlCommUpdate.ExecuteNonQuery()
-                    sqlCommUpdate.Dispose()
-                    sqlConUpdate.Dispose()
+                    auditIDs.Add(sqlDR("auditID"))
                 End While
                 '' Add final part of xml
                 reportXML = reportXML + "</Items></SHIFTCHANGE>"
@@ -549,6 +540,14 @@ Partial Public Class mobile
             sqlComm.Parameters.AddWithValue("@deviceID", If(deviceID, ""))
             sqlComm.ExecuteNonQuery()
             sqlComm.Dispose()
+            '' update the records as processed, only once the report holding them is inserted
+            For Each auditID As Object In auditIDs
+                Dim UpdateString As String = "UPDATE mb_ActivityAudit SET done=1 WHERE auditID=@auditID"
+                Dim sqlCommUpdate As New SqlClient.SqlCommand(UpdateString, sqlConn)
+                sqlCommUpdate.Parameters.AddWithValue("@auditID", auditID)
+                sqlCommUpdate.ExecuteNonQuery()
+                sqlCommUpdate.Dispose()
+            Next
             sqlConn.Dispose()
 
             Return New boolMessage(True, "The report was saved successfully")

@@ -106,6 +106,11 @@ Public Class ShiftStartTests
         Assert.Contains("<Value>Full</Value><Image></Image>", CStr(reports.Rows(0)(0)))
         Assert.Equal("", reports.Rows(1)(0))
         Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM mb_ActivityAudit WHERE deviceID=@p0 AND clientID=1 AND done=1", device)))
+        Dim vehicle2 As String = Code()
+        m.insertValues("recordActivity", {CStr(act), CStr(act), "U1", device, vehicle2, "0"})
+        m.insertValues("recordActivity", {CStr(act), "", "U1", device, vehicle2, "0"})
+        Assert.False(m.insertValues("vehicleCheckReport", {"U1", "1", vehicle2, device}).booleanValue)
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM mb_ActivityAudit WHERE vehicleID=@p0 AND done=1", vehicle2)))
     End Sub
 
     <Fact>
