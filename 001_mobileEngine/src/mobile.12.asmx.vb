@@ -181,7 +181,7 @@ Partial Public Class mobile
 
     ''' <summary>
     ''' Signs the device out of the area through mb_logoutDeviceNew. Failures are logged under 50400
-    ''' and not passed back to the caller.
+    ''' and passed back to the caller as a False message.
     ''' </summary>
     <WebMethod()>
     Public Function resetArea(ByVal areaCode As String, ByVal deviceID As String) As boolMessage
@@ -194,9 +194,11 @@ Partial Public Class mobile
             dB.AddInParameter(dbCmd, "areaCode", DbType.String, areaCode)
             dB.AddInParameter(dbCmd, "deviceID", DbType.String, deviceID)
             dB.ExecuteNonQuery(dbCmd)
+            resetArea = New boolMessage(True, "Successfully logged out")
 
         Catch ex As Exception
             errorHandler.logServerError(ex, 50400, "ResetArea: areaCode=" & areaCode & "; deviceID=" & deviceID)
+            resetArea = New boolMessage(False, ex.Message)
         Finally
             If Not IsNothing(dbCmd) Then
                 dbCmd.Dispose()
@@ -259,9 +261,10 @@ Partial Public Class mobile
     <WebMethod()> _
     Public Sub getListenerSystemInformation(ByVal dSet As DataSet, ByVal clientID As Integer)
         Dim dRows, aVRows As DataRow()
+        Dim sqlConn As SqlClient.SqlConnection = Nothing
 
         Try
-            Dim sqlConn As New SqlClient.SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            sqlConn = New SqlClient.SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             sqlConn.Open()
             Dim stmtu, sqlStmt1, sqlStmt2, stmt As String
             ' Every user row for this client is flagged 'N' before the sync, and the delete
@@ -339,6 +342,10 @@ Partial Public Class mobile
         Finally
             If Not IsNothing(dSet) Then
                 dSet = Nothing
+            End If
+            If Not IsNothing(sqlConn) Then
+                sqlConn.Dispose()
+                sqlConn = Nothing
             End If
         End Try
     End Sub
@@ -495,8 +502,9 @@ Partial Public Class mobile
     End Sub
 
     ''' <summary>
-    ''' Builds the DESPATCH document element by element, inserting each value as given, and sends it
-    ''' as the single input parameter.
+    ''' Builds the DESPATCH document element by element, inserting each value as given but the
+    ''' barcode text, which is escaped (the report is stored as markup), and sends it as the single
+    ''' input parameter.
     ''' </summary>
     Private Function updateResponseStatus(ByVal notifyID As String, _
                                           ByVal OBNumber As String, _
@@ -517,7 +525,7 @@ Partial Public Class mobile
             updateDoc = updateDoc & "<SendDate>" & sendDate & "</SendDate>"
             updateDoc = updateDoc & "<latitude>" & latitude & "</latitude>"
             updateDoc = updateDoc & "<longitude>" & longitude & "</longitude>"
-            updateDoc = updateDoc & "<barcode>" & barcode & "</barcode>"
+            updateDoc = updateDoc & "<barcode>" & System.Security.SecurityElement.Escape(barcode) & "</barcode>"
             updateDoc = updateDoc & "<report>" & report & "</report></DESPATCH>"
 
             Dim param(0) As SqlParameter

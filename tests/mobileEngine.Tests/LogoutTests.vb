@@ -51,7 +51,7 @@ Public Class LogoutTests
         m.resetArea("other", o(0))
         m.resetArea(o(3), o(5))
         Assert.Equal("Open", Login(o(2))("status"))
-        m.resetArea(o(3), o(0))
+        Assert.True(m.resetArea(o(3), o(0)).booleanValue)
 
         Assert.Equal("Closed", Login(o(2))("status"))
         Assert.Equal(0, CInt(Login(o(2))("done")))
