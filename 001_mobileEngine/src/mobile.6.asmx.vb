@@ -217,8 +217,9 @@ Partial Public Class mobile
 #Region "Gets Report Codes and Error Messages"
     <WebMethod(Description:="Returns an Array Of Messages with their respective codes.")> _
    Public Function getReportText(ByVal reportCategory As Integer, ByVal ClientID As Integer) As intMessage()
+        Dim conn As SqlConnection = Nothing
         Try
-            Dim conn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            conn = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             conn.Open()
             Dim codes() As intMessage
             Dim counter As Integer = 0
@@ -241,6 +242,8 @@ Partial Public Class mobile
 
         Catch ex As Exception
             Call logServerError(ex, 50201)
+        Finally
+            If Not IsNothing(conn) Then conn.Dispose()
         End Try
     End Function
 #End Region
@@ -271,6 +274,7 @@ Partial Public Class mobile
             End If
             read.Close()
             com.Dispose()
+            conn.Close()
 
             Return activityID
 
@@ -582,6 +586,7 @@ Partial Public Class mobile
             End If
             read2.Close()
             com.Dispose()
+            conn.Close()
             getVehicleID = vehicleID
 
         Catch ex As Exception
