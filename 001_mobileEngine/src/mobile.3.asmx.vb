@@ -93,9 +93,9 @@ Partial Public Class mobile
     <WebMethod()> _
     Function queueEmail(ByVal templateID As Integer, ByVal deviceID As String, ByVal notes As String, ByVal attach As String, ByVal userID As String, ByVal ext As String, ByVal special As String) As intMessage
         Dim clientID As Integer = 0
+        Dim conn As SqlClient.SqlConnection = Nothing
         Try
             Dim docID As Integer = 0
-            Dim conn As SqlClient.SqlConnection
             conn = New SqlClient.SqlConnection(Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             conn.Open()
             Dim sqlQueryString As String = "SELECT clientID FROM mb_deviceNumber with(NOLOCK) WHERE deviceID=@deviceID"
@@ -136,6 +136,8 @@ Partial Public Class mobile
         Catch ex As Exception
             queueEmail = New intMessage(0, ex.Message)
             errorHandler.logServerError(ex, 23, Nothing)
+        Finally
+            If Not IsNothing(conn) Then conn.Close()
         End Try
     End Function
 
@@ -289,8 +291,8 @@ Partial Public Class mobile
         Dim returnMessage As boolMessage
         Dim sendUserID As String = Nothing
         Dim sendClientID As Integer = 0
+        Dim conn As SqlClient.SqlConnection = Nothing
         Try
-            Dim conn As SqlClient.SqlConnection
             conn = New SqlClient.SqlConnection(Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             conn.Open()
             Dim sqlQueryString As String = "SELECT * FROM mb_Documents with(NOLOCK) WHERE docID=" & docID
@@ -334,6 +336,7 @@ Partial Public Class mobile
                 End If
                 readData2.Close()
                 commCommand2.Dispose()
+                conn2.Close()
                 message.Subject = readData("docReference")
                 Dim messageBody As String = Nothing
                 messageBody = "<HEAD><STYLE type=""text/css"">body {font-family: calibri, arial, helvetica; font-size: 14px; color:#000000; }</STYLE></HEAD><BODY>" & readData("docNotes") & "</BODY></HTML>"
@@ -368,6 +371,8 @@ Partial Public Class mobile
         Catch ex As Exception
             errorHandler.logServerError(ex, 24, Nothing)
             returnMessage = New boolMessage(False, ex.Message)
+        Finally
+            If Not IsNothing(conn) Then conn.Close()
         End Try
         Try
             Dim sqlString As String = Nothing
