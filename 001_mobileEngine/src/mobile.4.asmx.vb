@@ -92,11 +92,13 @@ Partial Public Class mobile
 
     <WebMethod()> Public Function updatePanic(ByVal panicID As Integer, ByVal latitude As String, ByVal longitude As String) As boolMessage
         Dim response As New boolMessage(False, Nothing)
+        Dim conn As SqlConnection = Nothing
+        Dim conn2 As SqlConnection = Nothing
         Try
-            Dim conn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString())
+            conn = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString())
             conn.Open()
 
-            Dim conn2 As SqlConnection = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString())
+            conn2 = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString())
             conn2.Open()
 
             Dim sql As String
@@ -125,6 +127,9 @@ Partial Public Class mobile
         Catch ex As Exception
             errorHandler.logServerError(ex, 141, Nothing)
             response = New boolMessage(False, ex.Message)
+        Finally
+            If Not IsNothing(conn) Then conn.Close()
+            If Not IsNothing(conn2) Then conn2.Close()
         End Try
 
         Return response
@@ -141,7 +146,7 @@ Partial Public Class mobile
 #Region "app version 3.5.04"
 
     Private Function clean(ByVal inputStr As String) As String
-        Return Replace(inputStr, "'", "''")
+        Return inputStr
     End Function
 
     <WebMethod()> Public Function logSimpleResponseCall(ByVal clientCode As Integer, ByVal OBNumber As String, ByVal deviceID As String, ByVal alarmType As String, _
@@ -168,9 +173,6 @@ Partial Public Class mobile
                         keyHoldersStr = keyHoldersStr & ";"
                     End If
                 Next
-
-                passwordOptionsStr = Replace(passwordOptionsStr, "'", "''")
-                keyHoldersStr = Replace(keyHoldersStr, "'", "''")
             Catch ex As Exception
 
             End Try
@@ -244,9 +246,6 @@ Partial Public Class mobile
                         keyHoldersStr = keyHoldersStr & ";"
                     End If
                 Next
-
-                passwordOptionsStr = Replace(passwordOptionsStr, "'", "''")
-                keyHoldersStr = Replace(keyHoldersStr, "'", "''")
             Catch ex As Exception
 
             End Try
@@ -322,9 +321,6 @@ Partial Public Class mobile
                         keyHoldersStr = keyHoldersStr & ";"
                     End If
                 Next
-
-                passwordOptionsStr = Replace(passwordOptionsStr, "'", "''")
-                keyHoldersStr = Replace(keyHoldersStr, "'", "''")
             Catch ex As Exception
 
             End Try
@@ -396,9 +392,6 @@ Partial Public Class mobile
                         keyHoldersStr = keyHoldersStr & ";"
                     End If
                 Next
-
-                passwordOptionsStr = Replace(passwordOptionsStr, "'", "''")
-                keyHoldersStr = Replace(keyHoldersStr, "'", "''")
             Catch ex As Exception
 
             End Try
@@ -471,9 +464,6 @@ Partial Public Class mobile
                         keyHoldersStr = keyHoldersStr & ";"
                     End If
                 Next
-
-                passwordOptionsStr = Replace(passwordOptionsStr, "'", "''")
-                keyHoldersStr = Replace(keyHoldersStr, "'", "''")
             Catch ex As Exception
 
             End Try
