@@ -408,15 +408,17 @@ Partial Public Class mobile
     Function getResourceFUMap(ByVal responseID As Integer) As String()
 
         Dim result(2) As String
+        Dim cn As SqlConnection = Nothing
+        Dim cn_update As SqlConnection = Nothing
 
         Try
 
             Dim SQL_resource As String
 
-            Dim cn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            cn = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             ' The update goes through cn_update because cn still has dr_resource open at that
             ' point.
-            Dim cn_update As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            cn_update = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             cn.Open()
             cn_update.Open()
 
@@ -447,6 +449,7 @@ Partial Public Class mobile
                 Dim ReferenceID2 As String = ""
 
                 BRIROTOEventLog(ReferenceID1, requestName, responseName, ReferenceID2)
+                Return result
 
             End If
 
@@ -480,6 +483,9 @@ Partial Public Class mobile
             ' here we will log the exception against the method with the error number
             errorHandler.logServerError(ex, 11115, Nothing)
             result = Nothing
+        Finally
+            If Not cn Is Nothing Then cn.Close()
+            If Not cn_update Is Nothing Then cn_update.Close()
         End Try
         Return result
 

@@ -195,7 +195,7 @@ Public Class DespatchTests
     <Fact>
     Public Sub AFindUMapOrProfileThatWasNeverUploadedIsNothing()
         Dim m As New mobile
-        Assert.Null(m.getResourceFUMap(-9))
+        Assert.Equal(New String() {Nothing, Nothing, Nothing}, m.getResourceFUMap(-9))
         Assert.Null(Assert.Single(m.getResourceFUMapRefresh(-9)))
         Assert.All(m.getUserProfileInfo(-9), Sub(v) Assert.Null(v))
         Assert.Equal({"FUMNA", "FCPNI"}, Events(-9, "FURES").Distinct().ToArray())
