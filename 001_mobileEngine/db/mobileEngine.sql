@@ -270,6 +270,10 @@ CREATE TABLE mb_LanguageEntries (
   langID int NOT NULL,
   value nvarchar(1000) NOT NULL)
 GO
+CREATE TABLE mb_Languages (
+  languageID int NOT NULL,
+  languageName nvarchar(100) NOT NULL)
+GO
 -- no column named done: checkForUpdates joins this table with mb_deviceUpdate and names done unqualified
 CREATE TABLE mb_Updates (
   updateID int IDENTITY(1,1) PRIMARY KEY,

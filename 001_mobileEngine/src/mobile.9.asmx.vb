@@ -88,10 +88,11 @@ Partial Public Class mobile
     Public Function getLanguages() As intMessage()
         Dim lang(0) As intMessage
         Dim i As Integer = 0
+        Dim conn As SqlConnection = Nothing
         Try
-            Dim conn As New SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            conn = New SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             conn.Open()
-            Dim txtSQL As String = ""
+            Dim txtSQL As String = "SELECT * FROM mb_Languages with(NOLOCK) "
             Dim cmdLang As New SqlCommand(txtSQL, conn)
             Dim rdLang As SqlDataReader = cmdLang.ExecuteReader()
             If rdLang.HasRows = True Then
@@ -110,6 +111,8 @@ Partial Public Class mobile
             logServerError(ex, 57, Nothing)
             ' Error code 57 here matches the code passed to logServerError.
             lang(0) = New intMessage(0, "An error occured while retrieving the language list. Error Code 57")
+        Finally
+            If Not conn Is Nothing Then conn.Close()
         End Try
         Return lang
     End Function

@@ -44,4 +44,13 @@ Public Class ResourceTests
         Assert.Equal("Aangekom", m.getLanguageString(stringID, 2))
         Assert.Null(m.getLanguageString(stringID, 3))
     End Sub
+
+    <Fact>
+    Public Sub TheLanguageListHoldsTheLanguages()
+        Dim m As New mobile
+        Dim languageID As Integer = New Random().Next(100000, 900000)
+        Scalar("INSERT INTO mb_Languages (languageID, languageName) VALUES (@p0, 'Afrikaans')", languageID)
+
+        Assert.Equal("Afrikaans", Assert.Single(m.getLanguages(), Function(l) l.intValue = languageID).message)
+    End Sub
 End Class
