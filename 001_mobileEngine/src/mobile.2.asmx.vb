@@ -90,6 +90,7 @@ Partial Public Class mobile
                 ds.Dispose()
             End If
             rdr.Close()
+            con.Dispose()
 
             Return "File created successfully"
         Catch ex As Exception
@@ -265,6 +266,7 @@ Partial Public Class mobile
             'create a dataset
             Dim ds As New DataSet
             ds = FillDataSet(resourceFile)
+            ds.Tables("resource").Clear()
 
             Dim dr As DataRow
             Dim nds As New DataSet
@@ -311,7 +313,7 @@ Partial Public Class mobile
             drs = ds.Tables(tableName).Select(Nothing, colName, DataViewRowState.CurrentRows)
 
             If drs.Length > 0 Then
-                rowCount = CInt(ds.Tables(tableName).Rows(UBound(drs))(fieldName).ToString)
+                rowCount = drs.Max(Function(r) CInt(r(fieldName).ToString))
             Else
                 rowCount = 0
             End If

@@ -27,6 +27,8 @@ Public Class ResourceTests
         Dim rebuilt As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), name)).FullName, name & ".res")
         Assert.True(m.createResourceFileFromDatabase(rebuilt))
         Assert.Equal(expected, ReadResources(rebuilt))
+        Assert.True(m.createResourceFileFromDatabase(rebuilt))
+        Assert.Equal(expected, ReadResources(rebuilt))
     End Sub
 
     <Fact>
