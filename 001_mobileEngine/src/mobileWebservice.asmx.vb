@@ -60,9 +60,10 @@ Partial Public Class mobile
 #Region "TCPclient"
 
     Public Function TCPclient(ByVal deviceID As String, ByVal msg As String) As boolMessage
+        Dim client As TcpClient = Nothing
         Try
             ' Create a TcpClient object at the IP and port no
-            Dim client As New TcpClient()
+            client = New TcpClient()
             client.Connect(getIPaddress(deviceID), 8080)
             Dim networkStream As NetworkStream = client.GetStream()
             If networkStream.CanWrite And networkStream.CanRead Then
@@ -89,6 +90,8 @@ Partial Public Class mobile
         Catch ex As Exception
             Call logServerError(ex, 35, Nothing)
             Return New boolMessage(False, ex.Message)
+        Finally
+            If Not IsNothing(client) Then client.Close()
         End Try
 
     End Function
@@ -97,9 +100,10 @@ Partial Public Class mobile
 
     Private Function getIPaddress(ByVal deviceID As String) As String
         Dim result As String = Nothing
+        Dim mainDBConn As SqlConnection = Nothing
         Try
 
-            Dim mainDBConn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            mainDBConn = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             mainDBConn.Open()
 
             Dim str As String = "SELECT * FROM mb_DeviceNumber with(NOLOCK) WHERE deviceID=@deviceID"
@@ -116,6 +120,8 @@ Partial Public Class mobile
         Catch ex As Exception
             Call logServerError(ex, 50216, Nothing)
             result = Nothing
+        Finally
+            If Not IsNothing(mainDBConn) Then mainDBConn.Close()
         End Try
         Return result
 
@@ -233,35 +239,43 @@ Partial Public Class mobile
 
     <WebMethod()> _
     Public Function fileReasonForDecline(ByVal responseID As Integer, ByVal reason As String, ByVal latitude As String, ByVal longitude As String) As boolMessage
+        Dim mainDBConn As SqlConnection = Nothing
         Try
 
-            Dim mainDBConn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            mainDBConn = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             mainDBConn.Open()
             Dim strCommand As String = "UPDATE mb_Responses SET report=@reason, done=0 WHERE responseID=" & responseID
             Dim comm As New SqlClient.SqlCommand(strCommand, mainDBConn)
             comm.Parameters.AddWithValue("@reason", If(reason, String.Empty))
             comm.ExecuteNonQuery()
+            comm.Dispose()
             Return New boolMessage(True, "Successfully recorded reason")
         Catch ex As Exception
             Call logServerError(ex, 50200, Nothing)
             Return New boolMessage(False, ex.Message)
+        Finally
+            If Not IsNothing(mainDBConn) Then mainDBConn.Close()
         End Try
     End Function
 
     <WebMethod()> _
     Public Function fileReasonForDeclineFindU(ByVal responseID As Integer, ByVal reason As String, ByVal latitude As String, ByVal longitude As String) As boolMessage
+        Dim mainDBConn As SqlConnection = Nothing
         Try
 
-            Dim mainDBConn As New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            mainDBConn = New SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             mainDBConn.Open()
             Dim strCommand As String = "UPDATE mb_ResponsesFindU SET report=@reason, done=0 WHERE responseID=" & responseID
             Dim comm As New SqlClient.SqlCommand(strCommand, mainDBConn)
             comm.Parameters.AddWithValue("@reason", If(reason, String.Empty))
             comm.ExecuteNonQuery()
+            comm.Dispose()
             Return New boolMessage(True, "Successfully recorded reason")
         Catch ex As Exception
             Call logServerError(ex, 50205, Nothing)
             Return New boolMessage(False, ex.Message)
+        Finally
+            If Not IsNothing(mainDBConn) Then mainDBConn.Close()
         End Try
     End Function
 #End Region
@@ -294,6 +308,8 @@ Partial Public Class mobile
                     mainDBConn3.Dispose()
                     resetDeviceStatus = New boolMessage(True, "Status changed successfully")
                 End If
+            Else
+                resetDeviceStatus = New boolMessage(False, "This user is currently logged out")
             End If
             reader2.Close()
             command2.Dispose()

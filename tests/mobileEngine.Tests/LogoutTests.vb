@@ -70,6 +70,7 @@ Public Class LogoutTests
         Assert.Equal("The device was reset successfully", m.resetDeviceStatus_New(o2(0), 1, "response", o2(3), o2(4)).message)
         Assert.Equal("This user is currently logged out", m.resetDeviceStatus(loggedOut, 1, "Open", "A", "V").message)
         Assert.Equal("The device is not currently logged in", m.resetDeviceStatus_New(loggedOut, 1, "Open", "A", "V").message)
+        Assert.Equal("This user is currently logged out", m.resetDeviceStatus(NewDevice(), 1, "Open", "A", "V").message)
 
         Assert.Equal("On Break", Login(o(2))("status"))
         Assert.Equal("response", Login(o2(2))("status"))
