@@ -19,12 +19,15 @@ Partial Public Class mobile
 
     <WebMethod()> _
       Public Function cancelDespatch(ByVal clientCode As Integer, ByVal OBNumber As String, ByVal deviceID As String) As boolMessage
+        Dim o_dbOBMainConn As SqlClient.SqlConnection = Nothing
+        Dim o_dbConnection_Conf As SqlClient.SqlConnection = Nothing
+        Dim cancel_dbconn As SqlClient.SqlConnection = Nothing
 
         Try
-            Dim o_dbOBMainConn As New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            o_dbOBMainConn = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             o_dbOBMainConn.Open()
 
-            Dim o_dbConnection_Conf As New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            o_dbConnection_Conf = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             o_dbConnection_Conf.Open()
 
 
@@ -57,7 +60,7 @@ Partial Public Class mobile
                     resp1DR.Read()
                     responseID = resp1DR("responseID")
 
-                    Dim cancel_dbconn As New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+                    cancel_dbconn = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
                     cancel_dbconn.Open()
                     Dim stmt1 As String = "UPDATE mb_loginTable SET status='Open' WHERE logID=" & loginRdr("logID")
                     Dim cmd1 As New SqlCommand(stmt1, cancel_dbconn)
@@ -90,17 +93,24 @@ Partial Public Class mobile
             errorHandler.logServerError(ex, 50222, Nothing)
             textFiles.SaveTextToFile(Now & ": Errormsg: " & ex.Message & "; variables: clientCode=" & clientCode & ";OBnumber=" & OBNumber & ";deviceID=" & deviceID, settings.logFile, True, "")
             Return New boolMessage(False, ex.Message)
+        Finally
+            If Not IsNothing(o_dbOBMainConn) Then o_dbOBMainConn.Close()
+            If Not IsNothing(o_dbConnection_Conf) Then o_dbConnection_Conf.Close()
+            If Not IsNothing(cancel_dbconn) Then cancel_dbconn.Close()
         End Try
     End Function
 
     <WebMethod()> _
           Public Function cancelDespatchFindU(ByVal clientCode As Integer, ByVal OBNumber As String, ByVal deviceID As String) As boolMessage
+        Dim o_dbOBMainConn As SqlClient.SqlConnection = Nothing
+        Dim o_dbConnection_Conf As SqlClient.SqlConnection = Nothing
+        Dim cancel_dbconn As SqlClient.SqlConnection = Nothing
 
         Try
-            Dim o_dbOBMainConn As New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            o_dbOBMainConn = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             o_dbOBMainConn.Open()
 
-            Dim o_dbConnection_Conf As New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+            o_dbConnection_Conf = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             o_dbConnection_Conf.Open()
 
 
@@ -133,7 +143,7 @@ Partial Public Class mobile
                     resp1DR.Read()
                     responseID = resp1DR("responseID")
 
-                    Dim cancel_dbconn As New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
+                    cancel_dbconn = New SqlClient.SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
                     cancel_dbconn.Open()
                     Dim stmt1 As String = "UPDATE mb_loginTable SET status='Open' WHERE logID=" & loginRdr("logID")
                     Dim cmd1 As New SqlCommand(stmt1, cancel_dbconn)
@@ -166,6 +176,10 @@ Partial Public Class mobile
             errorHandler.logServerError(ex, 50222, Nothing)
             textFiles.SaveTextToFile(Now & ": Errormsg: " & ex.Message & "; variables: clientCode=" & clientCode & ";OBnumber=" & OBNumber & ";deviceID=" & deviceID, settings.logFile, True, "")
             Return New boolMessage(False, ex.Message)
+        Finally
+            If Not IsNothing(o_dbOBMainConn) Then o_dbOBMainConn.Close()
+            If Not IsNothing(o_dbConnection_Conf) Then o_dbConnection_Conf.Close()
+            If Not IsNothing(cancel_dbconn) Then cancel_dbconn.Close()
         End Try
     End Function
 
@@ -299,11 +313,11 @@ Public Function getResponseInfo(ByVal deviceID As String) As responseInfo
             retRdr.Dispose()
             retCmd.Dispose()
             o_dbOBMainConn.Dispose()
-            Return respInfo
+            If Not IsNothing(respInfo) Then Return respInfo
 
 
         Catch ex As Exception
-
+            errorHandler.logServerError(ex, 50224, "getResponseInfo: deviceID=" & deviceID)
         End Try
 
         Try
@@ -329,7 +343,8 @@ Public Function getResponseInfo(ByVal deviceID As String) As responseInfo
 
 
         Catch ex As Exception
-
+            errorHandler.logServerError(ex, 50225, "getResponseInfo FindU: deviceID=" & deviceID)
+            Throw
         End Try
 
     End Function
@@ -558,6 +573,7 @@ Public Function getResponseInfo(ByVal deviceID As String) As responseInfo
                         End If
                         startCmd.Dispose()
                     Catch ex As Exception
+                        administerBreak_Old = New boolMessage(False, ex.Message)
                         errorHandler.logServerError(ex, 50214, Nothing)
                     Finally
                         startRdr.Close()
@@ -598,6 +614,7 @@ Public Function getResponseInfo(ByVal deviceID As String) As responseInfo
 
 
                     Catch ex As Exception
+                        administerBreak_Old = New boolMessage(False, ex.Message)
                         errorHandler.logServerError(ex, 50215, Nothing)
                     Finally
                         endRdr.Close()

@@ -19,6 +19,7 @@ Partial Public Class mobile
         Dim myConnRec As System.Data.SqlClient.SqlConnection
         Dim myDRite As System.Data.SqlClient.SqlDataReader
         Dim myCommand As System.Data.SqlClient.SqlCommand
+        Dim reportIn As String = reportMsg
 
         Try
             reportMsg = Replace(reportMsg, "'", "''")
@@ -185,7 +186,7 @@ Partial Public Class mobile
 
 
             Try
-                reportMsg = Replace(reportMsg, "'", "''")
+                reportMsg = Replace(reportIn, "'", "''")
                 reportMsg = Replace(reportMsg, ";", "")
                 reportMsg = Replace(reportMsg, "&", "&amp;")
 

@@ -168,6 +168,11 @@ Public Class DespatchTests
         Dim msg As String = Assert.Single(m.getDeviceUpdate(device))
         Assert.StartsWith("<msg><dvc>" & device & "</dvc><cmd>13</cmd><content>" & id & "|Jo|CLIENT: Jo; ADDRESS: 2 Side St|Blue car|pw|Kim;Lee|Person|", msg)
         Assert.Contains((reports + 1) & ",All clear;", msg)
+        Assert.Equal(id, m.getResponseInfo(device).responseID)
+        Dim unreadable As String = NewDevice()
+        Scalar("INSERT INTO mb_Responses (deviceID) VALUES (@p0)", unreadable)
+        Scalar("INSERT INTO mb_ResponsesFindU (deviceID) VALUES (@p0)", unreadable)
+        Assert.ThrowsAny(Of Exception)(Function() m.getResponseInfo(unreadable))
 
         Assert.Equal("The response was accepted", m.respondToCallFindU(id, device, "V1", "officer", "accept").message)
         Assert.Equal("Arrival logged successfully", m.logArrivalFindU(id, "3", "4").message)
@@ -186,10 +191,10 @@ Public Class DespatchTests
         Assert.Equal({"30", "ABC123", "PIC"}, {profile(0), profile(9), profile(15)})
         Assert.Equal(1, Scalar("SELECT done FROM mb_UserProfile WHERE responseID=@p0", id))
 
-        Assert.True(m.fileResponseReport(id, Report(reports + 1, "x", "pw"), "", "1", "2", "").booleanValue)
+        Assert.True(m.fileResponseReport(id, Report(reports + 1, "Kim's gate & door", "pw"), "", "1", "2", "").booleanValue)
         Assert.Equal("closed", Scalar("SELECT status FROM mb_ResponsesFindU WHERE responseID=@p0", id))
-        ' the password event depends on the mb_Responses row with the same ID, which the report also files
-        Assert.Equal({"FMAPR", "FCLS"}, Events(id, "FURES").Where(Function(e) Not e.StartsWith("FPAS")).ToArray())
+        Assert.Equal("<REPORT><REPORTCODE>R01</REPORTCODE><REPORTTEXT>Kim's gate &amp; door</REPORTTEXT><PASSWORD>CORRECT</PASSWORD></REPORT>", Scalar("SELECT report FROM mb_ResponsesFindU WHERE responseID=@p0", id))
+        Assert.Equal({"FMAPR", "FPASC", "FCLS"}, Events(id, "FURES"))
     End Sub
 
     <Fact>
