@@ -665,7 +665,9 @@ Partial Public Class mobile
                             ss(0) = assignValue(reader_tcpConnections, "connID")
                             ss(1) = assignValue(reader_tcpConnections, "deviceID")
                             ss(2) = assignValue(reader_tcpConnections, "lastConn")
-                            ss(2) = DateTime.Parse(assignValue(reader_tcpConnections, "lastConn")).ToString("dd MMM yyyy HH:mm:ss.fff")
+                            If Not IsDBNull(reader_tcpConnections("lastConn")) Then
+                                ss(2) = DateTime.Parse(assignValue(reader_tcpConnections, "lastConn")).ToString("dd MMM yyyy HH:mm:ss.fff")
+                            End If
                             ss(3) = reader_tcpConnections("latitude")
                             ss(4) = reader_tcpConnections("longitude")
                             ReDim Preserve retComm(commArrayIndex)
