@@ -188,7 +188,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetResponses.Close()
+                    If Not readerGetResponses Is Nothing Then readerGetResponses.Close()
                 End Try
                 'GetResponses FINDU
                 Dim sqlGetResponsesFindU As String = "SELECT * FROM mb_ResponsesFindU with(NOLOCK) WHERE ((status='en route') OR (status='declined') OR (status='On client premises') OR (status='closed') OR (status='transmitted') OR (status='cancelled') OR (status='incident')) AND (done=0) AND (clientCode=" & clientID & ")"
@@ -339,7 +339,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetResponsesFindU.Close()
+                    If Not readerGetResponsesFindU Is Nothing Then readerGetResponsesFindU.Close()
                 End Try
                 'getDeviceExceptions
                 Dim sqlGetResponsesDEV As String = "SELECT a.status, a.responseID, a.deviceID, a.OBNumber, a.eventTime, a.latitude, a.longitude, a.done, b.listenerID, b.userID, b.alarmType, b.areaCode, b.clientCode, b.barcode FROM mb_deviceExceptions a with(NOLOCK) INNER JOIN mb_Responses b ON b.responseID=a.responseID WHERE (a.done=0) AND (b.clientCode=" & clientID & ")"
@@ -436,7 +436,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetResponsesDEV.Close()
+                    If Not readerGetResponsesDEV Is Nothing Then readerGetResponsesDEV.Close()
                 End Try
                 'Logins
                 Dim sqlGetLogins As String = "SELECT * FROM mb_loginTable with(NOLOCK) WHERE (status='Open') AND (areaID Is Not Null) AND (vehicleID Is Not NULL) AND (clientID=" & clientID & ") AND (done=0)"
@@ -469,7 +469,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetLogins.Close()
+                    If Not readerGetLogins Is Nothing Then readerGetLogins.Close()
                 End Try
                 'Logouts
                 Dim sqlGetLogouts As String = "SELECT * FROM mb_loginTable with(NOLOCK) WHERE (status='Closed') AND (areaID Is Not Null) AND (vehicleID Is Not NULL) AND (clientID=" & clientID & ") AND (done=0)"
@@ -502,7 +502,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetLogouts.Close()
+                    If Not readerGetLogouts Is Nothing Then readerGetLogouts.Close()
                 End Try
                 'Messaging
                 Dim sqlGetMessages As String = "SELECT * FROM mb_Messaging with(NOLOCK) WHERE done=0 AND destination=1 and clientID=" & clientID
@@ -532,7 +532,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetMessages.Close()
+                    If Not readerGetMessages Is Nothing Then readerGetMessages.Close()
                 End Try
                 'Breaks
                 Dim sqlGetBreaks As String = "SELECT mb_Breaks.* FROM mb_Breaks with(NOLOCK) INNER JOIN mb_deviceNumber ON mb_deviceNumber.deviceID = mb_Breaks.deviceID WHERE (mb_Breaks.done=0) and (mb_deviceNumber.clientID=" & clientID & ")"
@@ -591,7 +591,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetBreaks.Close()
+                    If Not readerGetBreaks Is Nothing Then readerGetBreaks.Close()
                 End Try
                 'Overdue Breaks
                 Dim sqlGetOverDueBreaks As String = "SELECT mb_Breaks.* FROM mb_Breaks with(NOLOCK) INNER JOIN mb_deviceNumber ON mb_deviceNumber.deviceID = mb_Breaks.deviceID WHERE (mb_breaks.endTime Is Null) AND (mb_breaks.status='approved') AND (mb_breaks.done=2) AND (getDate() > mb_Breaks.authorisedEnd) AND (mb_devicenumber.clientID = " & clientID & ")"
@@ -621,7 +621,7 @@ Partial Public Class mobile
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                 Finally
-                    readerGetOverDueBreaks.Close()
+                    If Not readerGetOverDueBreaks Is Nothing Then readerGetOverDueBreaks.Close()
                 End Try
                 'CallMe
                 Dim sqlGetCallMe As String = "SELECT mb_callMe.* FROM mb_CallMe with(NOLOCK) INNER JOIN mb_deviceNumber ON mb_deviceNumber.deviceID = mb_CallMe.deviceID WHERE (mb_CallMe.done=0) AND (mb_deviceNumber.clientID = " & clientID & ")"
@@ -651,7 +651,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    readerGetCallMe.Close()
+                    If Not readerGetCallMe Is Nothing Then readerGetCallMe.Close()
                 End Try
                 'tcpConnections
                 Dim sqlGet_tcpConnections As String = "SELECT mb_tcpConnections.* FROM mb_tcpConnections with(NOLOCK) INNER JOIN mb_deviceNumber ON mb_deviceNumber.deviceID = mb_tcpConnections.deviceID WHERE (mb_tcpConnections.done=0) AND (mb_deviceNumber.clientID=" & clientID & ")"
@@ -686,7 +686,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    reader_tcpConnections.Close()
+                    If Not reader_tcpConnections Is Nothing Then reader_tcpConnections.Close()
                 End Try
                 'tcpConnectionsOFFILNE
                 Dim sqlGet_tcpConnectionsOFFILNE As String = "SELECT mb_tcpConnections.* FROM mb_tcpConnections with(NOLOCK) INNER JOIN mb_deviceNumber ON mb_deviceNumber.deviceID = mb_tcpConnections.deviceID WHERE (mb_tcpConnections.done=-1) AND (mb_deviceNumber.clientID=" & clientID & ")"
@@ -713,7 +713,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    reader_tcpConnectionsOFFILNE.Close()
+                    If Not reader_tcpConnectionsOFFILNE Is Nothing Then reader_tcpConnectionsOFFILNE.Close()
                 End Try
                 'vehicleReports
                 Dim sqlGet_vehicleReports As String = "SELECT * FROM mb_vehicleReports with(NOLOCK) WHERE done=0 and clientID=" & clientID
@@ -743,7 +743,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    reader_vehicleReports.Close()
+                    If Not reader_vehicleReports Is Nothing Then reader_vehicleReports.Close()
                 End Try
                 'ClientIPs
                 Dim sqlGet_ClientIPs As String = "SELECT deviceID, IPaddress FROM mb_DeviceNumber with(NOLOCK) WHERE done=0 and clientID=" & clientID
@@ -771,7 +771,7 @@ Partial Public Class mobile
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     err = ex.Message
                 Finally
-                    reader_ClientIPs.Close()
+                    If Not reader_ClientIPs Is Nothing Then reader_ClientIPs.Close()
                 End Try
             Catch ex As Exception
                 errorHandler.logServerError(ex, 7710, Nothing)
