@@ -186,6 +186,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 77, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetResponses Is Nothing Then readerGetResponses.Close()
@@ -337,6 +338,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 77, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetResponsesFindU Is Nothing Then readerGetResponsesFindU.Close()
@@ -434,6 +436,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 77, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetResponsesDEV Is Nothing Then readerGetResponsesDEV.Close()
@@ -467,6 +470,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 82, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetLogins Is Nothing Then readerGetLogins.Close()
@@ -500,6 +504,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 82, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetLogouts Is Nothing Then readerGetLogouts.Close()
@@ -530,6 +535,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 79, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetMessages Is Nothing Then readerGetMessages.Close()
@@ -589,6 +595,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 3310, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetBreaks Is Nothing Then readerGetBreaks.Close()
@@ -620,6 +627,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 3311, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                 Finally
                     If Not readerGetOverDueBreaks Is Nothing Then readerGetOverDueBreaks.Close()
                 End Try
@@ -649,6 +657,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 3312, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not readerGetCallMe Is Nothing Then readerGetCallMe.Close()
@@ -684,6 +693,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 3313, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not reader_tcpConnections Is Nothing Then reader_tcpConnections.Close()
@@ -711,6 +721,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 3314, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not reader_tcpConnectionsOFFILNE Is Nothing Then reader_tcpConnectionsOFFILNE.Close()
@@ -741,6 +752,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 143, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not reader_vehicleReports Is Nothing Then reader_vehicleReports.Close()
@@ -769,6 +781,7 @@ Partial Public Class mobile
                     errorHandler.logServerError(ex, 3399, Nothing)
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    commArrayIndex += 1
                     err = ex.Message
                 Finally
                     If Not reader_ClientIPs Is Nothing Then reader_ClientIPs.Close()
