@@ -12,7 +12,7 @@ Partial Public Class mobile
 
 #Region "GET UPDATE"
     <WebMethod()>
-    Public Function getUpdate(ByVal clientID As Integer, ByVal err As String) As communication()
+    Public Function getUpdate(ByVal clientID As Integer, ByRef err As String) As communication()
         Dim retComm As communication() = Nothing
         Dim commArrayIndex As Integer = 0
         Try
@@ -628,6 +628,7 @@ Partial Public Class mobile
                     ReDim Preserve retComm(commArrayIndex)
                     retComm(commArrayIndex) = New communication("error", ex.Message & ex.StackTrace, Nothing)
                     commArrayIndex += 1
+                    err = ex.Message
                 Finally
                     If Not readerGetOverDueBreaks Is Nothing Then readerGetOverDueBreaks.Close()
                 End Try
