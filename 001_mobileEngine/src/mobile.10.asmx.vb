@@ -56,6 +56,7 @@ Partial Public Class mobile
                             Catch ex As Exception
                                 Dim boolMessage As New boolMessage(False, ex.Message)
                                 logServerError(ex, 41)
+                                Throw
                             Finally
                                 If Not IsNothing(getResponseCMD) Then
                                     getResponseCMD.Dispose()
