@@ -82,8 +82,12 @@ Partial Public Class mobile
 
             End If
         Catch ex As Exception
-            If msgarray Is Nothing Then ReDim msgarray(0)
-            msgarray(0) = ex.Message
+            Call errorHandler.logServerError(ex, 40010, "; deviceID=" & deviceID)
+        Finally
+            If Not IsNothing(oCmd) Then
+                oCmd.Dispose()
+                oCmd = Nothing
+            End If
         End Try
         Return msgarray
     End Function
