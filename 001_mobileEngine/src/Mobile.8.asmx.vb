@@ -168,10 +168,10 @@ Partial Public Class mobile
 
             'Create Parameters and add them to the command object
             cmd = db.GetStoredProcCommand("mb_GetUpdateDetails")
-            db.AddInParameter(cmd, "deviceID", DbType.Int32, deviceID)
-            db.AddInParameter(cmd, "sectionID", DbType.Int32, deviceID)
+            db.AddInParameter(cmd, "deviceID", DbType.String, deviceID)
+            db.AddInParameter(cmd, "sectionID", DbType.Int32, sectionID)
             'Use DAA to execute command and fill a datatable
-            db.ExecuteDataSet(cmd)
+            Return db.ExecuteDataSet(cmd)
 
         Catch ex As Exception
         End Try

@@ -40,6 +40,8 @@ Public Class UpdateTests
         Assert.Equal(updateItem.updateTypes.config, key.updateType)
         Assert.Null(m.checkForUpdates(device))
         Assert.Null(m.getDeviceUpdate(device))
+        Assign(app, device)
+        Assert.Equal(data.Substring(20000), m.DownloadFileSegment(device, 2).Tables(0).Rows(0)("updateFile"))
     End Sub
 
     <Fact>
