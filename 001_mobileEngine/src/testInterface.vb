@@ -18,6 +18,7 @@ Public Class testInterface
             ' FileMode.Create replaces any existing file at this path.
             Dim fs As New FileStream("C:\Development\testing\testXML.xml", FileMode.Create, FileAccess.Write)
             stream.WriteTo(fs)
+            fs.Close()
 
             MsgBox(_loginItem.loginMessage)
         Else
@@ -234,6 +235,7 @@ Public Class testInterface
         ' The selected item's intValue, the country key, is passed as the second argument.
         pass(1) = ComboBox1.Items(ComboBox1.SelectedIndex).intValue
         Dim allProvinces() As intMessage = mob.retrieveIntMsgs("getProvinces", pass)
+        ComboBox2.Items.Clear()
         For i As Integer = 0 To UBound(allProvinces)
             ComboBox2.Items.Add(allProvinces(i))
         Next
@@ -247,6 +249,7 @@ Public Class testInterface
         ' The selected province's intValue is passed the same way to fetch its suburbs.
         pass(1) = ComboBox2.Items(ComboBox2.SelectedIndex).intValue
         Dim allSuburbs() As intMessage = mob.retrieveIntMsgs("getSuburbs", pass)
+        ComboBox3.Items.Clear()
         For i As Integer = 0 To UBound(allSuburbs)
             ComboBox3.Items.Add(allSuburbs(i))
         Next
@@ -328,7 +331,7 @@ Public Class testInterface
                 Dim filedata() As Byte = FromBase64(base64)
                 Dim stm As New MemoryStream(filedata)
 
-                PictureBox1.Image = FromStream(stm)
+                PictureBox1.Image = New System.Drawing.Bitmap(FromStream(stm))
                 stm.Close()
                 stm.Dispose()
 
