@@ -90,7 +90,7 @@ Public Class xmlHandler
       Dim plainByte As Byte()
       mStream.Seek(0, IO.SeekOrigin.Begin)
       Dim c As Integer
-      ReDim plainByte(CInt(mStream.Length))
+      ReDim plainByte(CInt(mStream.Length) - 1)
       For c = mStream.Read(plainByte, 0, 20) To mStream.Length - 1
         plainByte(c) = Convert.ToByte(mStream.ReadByte())
       Next
@@ -116,6 +116,7 @@ Public Class xmlHandler
       fsOut.Close()
       fsOut.Dispose()
       mStreamOut.Close()
+      Return True
     Catch ex As Exception
       logServerError(ex, 7, Nothing)
       Throw ex
