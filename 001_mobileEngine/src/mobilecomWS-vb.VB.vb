@@ -8,7 +8,8 @@ Partial Public Class mobile
 
     ''' <summary>
     ''' Runs a stored procedure that returns no rows. Every exception is caught and logged with code
-    ''' 9402, so callers never see a failure and cannot tell whether the procedure ran.
+    ''' 9402, so callers never see a failure and cannot tell whether the procedure ran; only the
+    ''' error logger's own insert gets its failure back, thrown from logServerError.
     ''' </summary>
     Public Sub ExecuteSP(ByVal storedProc As String, ByVal param() As SqlClient.SqlParameter, Optional ByVal connStr As String = Nothing)
         Dim conn As New SqlClient.SQLConnection()
@@ -1011,18 +1012,23 @@ Public Module errorHandler
     ''' other concurrent requests to the file.
     ''' </summary>
     <ThreadStatic()> Private loggingToDB As Boolean
+    ''' <summary>
+    ''' Held by writeErrorToFile, so rows of concurrent requests reach the XML log one at a time.
+    ''' </summary>
+    Private errorFileLock As New Object
 
     Public Sub logServerError(ByVal err As Exception, ByVal errID As Integer, Optional ByVal errorParams As String = Nothing)
 
         ' This branch runs only when logServerError is re-entered through ExecuteSP while the
         ' database insert below is in progress. Writing straight to the XML file here stops the
-        ' call from reaching ExecuteSP again and looping without end.
+        ' call from reaching ExecuteSP again and looping without end. The database error is then
+        ' thrown back, so the outer call also writes the error it was logging.
         If loggingToDB Then
             If Not File.Exists(errorFile) Then
                 createErrorLogFile()
             End If
             Call writeErrorToFile(err, errID)
-            Return
+            Throw err
         End If
         Try
             Dim errMessage As String = err.Message
@@ -1056,10 +1062,9 @@ Public Module errorHandler
             'execute SP
             loggingToDB = True
             ' The flag is raised just before this Try and lowered in its Finally, so the next
-            ' error on this thread tries the database again even after a failure. ExecuteSP
-            ' catches its own exceptions, so a failed insert reaches the file through the guarded
-            ' branch above, carrying the database exception and code 9402 rather than the error
-            ' being logged.
+            ' error on this thread tries the database again even after a failure. A failed insert
+            ' reaches the file through the guarded branch above, carrying the database exception
+            ' and code 9402, and comes back out of ExecuteSP to the Catch below.
             Try
                 ' The connection string comes from the web.config app settings, not from
                 ' config.ini through settings.getSettings. getSettings reports its own failures
@@ -1069,13 +1074,13 @@ Public Module errorHandler
                 loggingToDB = False
             End Try
         Catch ex As Exception
-            ' Reached when building the parameters or reading the app setting throws; a missing
-            ' mainDBConnString fails at ToString. The file row records this exception under the
-            ' original errID.
+            ' Reached when building the parameters, reading the app setting or the insert fails;
+            ' a missing mainDBConnString fails at ToString. The file row records the error being
+            ' logged under its errID.
             If Not File.Exists(errorFile) Then
                 createErrorLogFile()
             End If
-            Call writeErrorToFile(ex, errID)
+            Call writeErrorToFile(err, errID)
         End Try
 
     End Sub
@@ -1116,10 +1121,11 @@ Public Module errorHandler
 
 
     Public Sub logDeviceError_Old(ByVal mobileDeviceID As String, ByVal userID As String, ByVal errMessage As String, ByVal inner As String, ByVal stack As String, ByVal errID As Integer)
+        Dim conn As SqlClient.SQLConnection = Nothing
         Try
             ' getSettings returns Nothing when the key is missing; Open then throws and the error
             ' goes to the file below.
-            Dim conn As New SqlClient.SQLConnection(settings.getSettings("mainDBConnString"))
+            conn = New SqlClient.SQLConnection(settings.getSettings("mainDBConnString"))
             conn.Open()
 
 
@@ -1147,6 +1153,7 @@ Public Module errorHandler
 
             conn.Dispose()
         Catch ex As Exception
+            If Not conn Is Nothing Then conn.Dispose()
             If Not File.Exists(errorFile) Then
                 createErrorLogFile()
             End If
@@ -1163,6 +1170,7 @@ Public Module errorHandler
     ''' set below; callers create it first when it is missing.
     ''' </summary>
     Private Sub writeErrorToFile(ByVal err As Exception, ByVal errCode As String, Optional ByVal userID As Integer = 0, Optional ByVal mobileDeviceID As Integer = 0)
+        System.Threading.Monitor.Enter(errorFileLock)
         Try
             Dim errData As New DataSet()
             Dim currError As System.IO.StringWriter
@@ -1186,6 +1194,8 @@ Public Module errorHandler
             ' Failures here go to textFiles with settings.logFile rather than back into
             ' logServerError.
             textFiles.SaveTextToFile("WriteErrorToFile: " & ex.Message, settings.logFile, True, "")
+        Finally
+            System.Threading.Monitor.Exit(errorFileLock)
         End Try
     End Sub
 
