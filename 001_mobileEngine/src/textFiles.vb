@@ -5,7 +5,7 @@ Module textFiles
     Public myDBString As String = Nothing
     Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, ByVal append As Boolean, Optional ByVal ErrInfo As String = "") As Boolean
         Dim bAns As Boolean = False
-        Dim objReader As StreamWriter
+        Dim objReader As StreamWriter = Nothing
         Try
 
             objReader = New StreamWriter(FullPath, append)
@@ -14,12 +14,15 @@ Module textFiles
             bAns = True
 
         Catch Ex As Exception
-
+            Try
+                If Not objReader Is Nothing Then objReader.Close()
+            Catch
+            End Try
         End Try
         Return bAns
     End Function
     Public Function ReadFile(ByVal fileNm As String) As String
-        Dim objReader As StreamReader
+        Dim objReader As StreamReader = Nothing
         Try
 
             objReader = New StreamReader(fileNm)
@@ -33,7 +36,8 @@ Module textFiles
             objReader.Close()
             Return fileData
         Catch Ex As Exception
-            Return "Error reading file"
+            If Not objReader Is Nothing Then objReader.Close()
+            Throw
         End Try
     End Function
 
