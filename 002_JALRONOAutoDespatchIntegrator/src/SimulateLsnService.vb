@@ -181,17 +181,13 @@ Public Class SimulateLsnService
         Dim localPcName As String = GetPCName()
 
         Dim db = System.Configuration.ConfigurationManager.ConnectionStrings("LsnConnString").ToString()
-        ' The text after "Database=" up to the next ";" is taken as the database name. For
-        ' "Server=S1;Database=D1;" the result is "D1". The key must be written in exactly that
-        ' case and followed by ";", otherwise Substring throws.
-        Dim beg As Integer = db.IndexOf("Database=") + 9                                  '[DATABASE]
-        Dim database As String = db.Substring(beg, db.IndexOf(";", beg) - beg)
+        ' The connection string's database, under any of its keywords and in any position. For
+        ' "Server=S1;Database=D1;" the result is "D1".
+        Dim database As String = New SqlClient.SqlConnectionStringBuilder(db).InitialCatalog
 
         Dim svr = System.Configuration.ConfigurationManager.ConnectionStrings("LsnConnString").ToString()
-        ' The server name is cut the same way, from "Server=" up to the next ";". For the example
-        ' above it is "S1".
-        Dim pos As Integer = svr.IndexOf("Server=") + 7
-        Dim server As String = svr.Substring(pos, svr.IndexOf(";", pos) - pos)
+        ' The server name is read the same way. For the example above it is "S1".
+        Dim server As String = New SqlClient.SqlConnectionStringBuilder(svr).DataSource
 
         ' For the example above this gives "PCNAME [S1].[D1]".
         Dim appInfo As String = (localPcName + " [" + server + "].[" + database + "]").ToString()
@@ -438,11 +434,11 @@ Public Class SimulateLsnService
 
                     ' The KEYHOLDERS column holds a fragment of repeated elements. Wrapping it in
                     ' one root element lets ReadXml parse it, and each repeated element becomes a
-                    ' row from which only NAME is kept.
+                    ' row from which only NAME is kept. An empty column gives no table and no rows.
                     xmlReader = System.Xml.XmlReader.Create(New System.IO.StringReader("<KEYHOLDERS>" + drarray(v)("KEYHOLDERS").ToString + "</KEYHOLDERS>"))
 
                     ds1.ReadXml(xmlReader)
-                    Dim rowKeyholder() As DataRow = ds1.Tables(0).Select
+                    Dim rowKeyholder() As DataRow = If(ds1.Tables.Count > 0, ds1.Tables(0).Select, New DataRow() {})
                     Dim keyholders() As String
                     For r As Integer = 0 To UBound(rowKeyholder)
                         ' The array grows by one entry per row. If there are no rows it stays
@@ -1167,7 +1163,7 @@ Public Class SimulateLsnService
             updateStr += "<LATITUDE>" & latitude & "</LATITUDE>"
             updateStr += "<LONGITUDE>" & longitude & "</LONGITUDE>"
             updateStr += "<BARCODE>" & barcode & "</BARCODE>"
-            updateStr += "<REPORT>" & UCase(report) & "</REPORT></DESPATCH>"
+            updateStr += "<REPORT>" & UCase(reportString) & "</REPORT></DESPATCH>"
 
             db.updateListener(mobileDevice, "UPDATE OB STATUS", updateStr)
 
@@ -1523,7 +1519,7 @@ Public Class SimulateLsnService
 
     ''' <summary>
     ''' Builds a COMMUNICATION document and sends it to the listener under commType for the device.
-    ''' Values are inserted as given, and Nothing gives an empty element.
+    ''' The device's and user's values are escaped for XML, and Nothing gives an empty element.
     ''' </summary>
     Private Sub updateCommunication(ByVal commType As String, ByVal status As String, ByVal id As Integer, ByVal deviceName As String, ByVal userCode As String, ByVal vehicleCode As String, ByVal areaCode As String, ByVal latitude As String, ByVal longitude As String, ByVal sendDate As String, ByVal msg As String, ByVal breakTime As Integer)
         Try
@@ -1532,14 +1528,14 @@ Public Class SimulateLsnService
             strXML += "<COMMTYPE>" & commType & "</COMMTYPE>"
             strXML += "<STATUS>" & status & "</STATUS>"
             strXML += "<ID>" & id & "</ID>"
-            strXML += "<DEVICENAME>" & deviceName & "</DEVICENAME>"
-            strXML += "<USERCODE>" & userCode & "</USERCODE>"
-            strXML += "<VEHICLECODE>" & vehicleCode & "</VEHICLECODE>"
-            strXML += "<AREACODE>" & areaCode & "</AREACODE>"
-            strXML += "<LATITUDE>" & latitude & "</LATITUDE>"
-            strXML += "<LONGITUDE>" & longitude & "</LONGITUDE>"
+            strXML += "<DEVICENAME>" & System.Security.SecurityElement.Escape(deviceName) & "</DEVICENAME>"
+            strXML += "<USERCODE>" & System.Security.SecurityElement.Escape(userCode) & "</USERCODE>"
+            strXML += "<VEHICLECODE>" & System.Security.SecurityElement.Escape(vehicleCode) & "</VEHICLECODE>"
+            strXML += "<AREACODE>" & System.Security.SecurityElement.Escape(areaCode) & "</AREACODE>"
+            strXML += "<LATITUDE>" & System.Security.SecurityElement.Escape(latitude) & "</LATITUDE>"
+            strXML += "<LONGITUDE>" & System.Security.SecurityElement.Escape(longitude) & "</LONGITUDE>"
             strXML += "<SENDDATE>" & sendDate & "</SENDDATE>"
-            strXML += "<MSG>" & msg & "</MSG>"
+            strXML += "<MSG>" & System.Security.SecurityElement.Escape(msg) & "</MSG>"
             strXML += "<BREAKTIME>" & breakTime & "</BREAKTIME>"
             strXML += "</COMMUNICATION>"
             baseline.updateListener(deviceName, commType, strXML)
@@ -1592,7 +1588,7 @@ Public Class SimulateLsnService
             params(3) = New System.Data.SqlClient.SqlParameter("@VehicleCode", SqlDbType.VarChar, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, vehicleCode)
             ' The formatted date text is converted to DateTime when the command runs.
             params(4) = New System.Data.SqlClient.SqlParameter("@LoginTime", SqlDbType.DateTime, 1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, formatDate(loginTime))
-            params(5) = New System.Data.SqlClient.SqlParameter("@JobName", SqlDbType.VarChar, 100, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, "testerjob")
+            params(5) = New System.Data.SqlClient.SqlParameter("@JobName", SqlDbType.VarChar, 100, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, If(jobName, String.Empty))
             params(6) = New System.Data.SqlClient.SqlParameter("@LogAction", SqlDbType.VarChar, 10, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, param)
 
             QueryExecuter("USP_MB_DEVICELOGIN_1", params)
@@ -1835,7 +1831,7 @@ Public Class SimulateLsnService
                     ' are reported as logins. Slots: 0 logID, 1 deviceID, 2 areaID, 3 userID, 4
                     ' vehicleID, 5 login time, 6 job name. processInstruction reads them by these
                     ' positions.
-                    Dim logExByUserStr As String = "SELECT a.*, (SELECT TOP 1 loginTime FROM mb_loginTable WHERE deviceID=a.deviceID) As loginTime, (SELECT TOP 1 logID FROM mb_loginTable with(NOLOCK) WHERE deviceID=a.deviceID ORDER BY loginTime DESC) AS logID FROM mb_deviceNumber a with(NOLOCK) WHERE (a.status='Open') AND (a.areaID Is Not Null) AND (a.vehicleID Is Not NULL) AND (a.clientID=@clientID) AND (a.done=0)"
+                    Dim logExByUserStr As String = "SELECT a.*, (SELECT TOP 1 loginTime FROM mb_loginTable WHERE deviceID=a.deviceID ORDER BY loginTime DESC) As loginTime, (SELECT TOP 1 logID FROM mb_loginTable with(NOLOCK) WHERE deviceID=a.deviceID ORDER BY loginTime DESC) AS logID FROM mb_deviceNumber a with(NOLOCK) WHERE (a.status='Open') AND (a.areaID Is Not Null) AND (a.vehicleID Is Not NULL) AND (a.clientID=@clientID) AND (a.done=0)"
                     Dim logExByUserCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(logExByUserStr, conn)
                     logExByUserCmd.Parameters.AddWithValue("@clientID", clientID)
                     reader2 = logExByUserCmd.ExecuteReader
@@ -2058,7 +2054,7 @@ Public Class SimulateLsnService
                             Dim overdue(5) As String
                             overdue(0) = assignValue(reader6, "breakID")
                             overdue(1) = assignValue(reader6, "vehicleID")
-                            overdue(2) = assignValue(reader6, "deviceID")
+                            overdue(2) = assignValue(reader6, "areaID")
                             overdue(3) = assignValue(reader6, "userID")
                             overdue(4) = assignValue(reader6, "deviceID")
                             If Not IsDBNull(reader6.Item("authorisedEnd")) Then

@@ -61,6 +61,28 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub StartReportsTheVersionWhenTheDatabaseComesLastInTheConnectionString()
+        Assert.NotNull(WaitFor(Function() ListenerScalar("SELECT AppVersion FROM AppVersions WHERE AppName = 'SIMULATELSNSERVICE'")))
+        Dim started As Date = Now
+        ' A copy of the service for client 0, with no semicolon after the database
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "integrator-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        For Each name As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
+            File.Copy(name, Path.Combine(folder, Path.GetFileName(name)))
+        Next
+        Dim config As String = Path.Combine(folder, "JALRONOAutoDespatchIntegrator.exe.config")
+        File.WriteAllText(config, File.ReadAllText(config).Replace("Database=Listener;User ID=sa;Password=standin;", "User ID=sa;Password=standin;Database=Listener").Replace("""clientID"" value=""1""", """clientID"" value=""0""").Replace("""getLsnSystemInformation"" value=""true""", """getLsnSystemInformation"" value=""false"""))
+        Dim copy As Process = Process.Start(New ProcessStartInfo("mono-service", "--debug -l:" & Path.Combine(folder, "lock") & " JALRONOAutoDespatchIntegrator.exe") With {.WorkingDirectory = folder, .UseShellExecute = False})
+        Try
+            Assert.NotNull(WaitFor(Function() ListenerScalar("SELECT AppVersion FROM AppVersions WHERE AppName = 'SIMULATELSNSERVICE' AND VersionDt >= @p0", started)))
+        Finally
+            copy.Kill()
+            copy.WaitForExit()
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub StartCopiesTheListenerUsersToTheMainDatabase()
         Assert.Equal("officer", WaitFor(Function() Scalar("SELECT userType FROM mb_ClientUsers WHERE userID = 'SYNC1' AND clientID = 1")))
     End Sub
@@ -69,15 +91,18 @@ Public Class ServiceTests
     Public Sub DespatchBecomesAResponseWithItsProfileAndIsLoggedWhileAnOfficerOffDutyFails()
         Dim device As String = SignedOn()
         Dim offDuty As String = NewDevice()
+        Dim noKeyholders As String = SignedOn()
         Dim detail As String = "<NotifyId>0</NotifyId><OBNumber>{0}</OBNumber><DeviceName>{1}</DeviceName><AlarmType>Burglary</AlarmType><Client>Sample Shop</Client><address>12 Sample Court</address><ResponseInst>Call a keyholder</ResponseInst><Directions>Left at the lights</Directions><Barcode>B1</Barcode><Latitude>-26.1</Latitude><Longitude>28.0</Longitude><password>secret</password><PasswordFalse1>a</PasswordFalse1><PasswordFalse2>b</PasswordFalse2><PasswordFalse3>c</PasswordFalse3><PasswordFalse4>d</PasswordFalse4><PasswordFalse5>e</PasswordFalse5><KEYHOLDERS>&lt;K&gt;&lt;NAME&gt;Jan&lt;/NAME&gt;&lt;/K&gt;&lt;K&gt;&lt;NAME&gt;Mia&lt;/NAME&gt;&lt;/K&gt;</KEYHOLDERS><showpassword>1</showpassword>"
 
         ListenerScalar("INSERT INTO UserProfile (OBNumber, MobileDevice, AGE, GENDER, PHOTO) VALUES (@p0, @p1, 34, 'F', 'iVBORw0KGgo=')", "OB-" & device, device)
         Notify("DESPATCH", device, "OB-" & device, String.Format(detail, "OB-" & device, device))
         Notify("DESPATCH", offDuty, "OB-" & offDuty, String.Format(detail, "OB-" & offDuty, offDuty))
+        Notify("DESPATCH", noKeyholders, "OB-" & noKeyholders, String.Format(detail, "OB-" & noKeyholders, noKeyholders).Replace("&lt;K&gt;&lt;NAME&gt;Jan&lt;/NAME&gt;&lt;/K&gt;&lt;K&gt;&lt;NAME&gt;Mia&lt;/NAME&gt;&lt;/K&gt;", ""))
 
         Assert.Contains("<Status>logged</Status>", ListenerUpdate("<OBNumber>OB-" & device & "</OBNumber>"))
         Assert.Equal("Jan;Mia", Scalar("SELECT keyHolders FROM mb_Responses WHERE listenerID = @p0 AND deviceID = @p1", "OB-" & device, device))
         Assert.Contains("<Status>failed</Status>", ListenerUpdate("<OBNumber>OB-" & offDuty & "</OBNumber>"))
+        Assert.Contains("<Status>logged</Status>", ListenerUpdate("<OBNumber>OB-" & noKeyholders & "</OBNumber>"))
         ' The profile always goes through the web service, to the site that .ci/run serves
         Assert.Equal("34", WaitFor(Function() Scalar("SELECT Age FROM mb_UserProfile WHERE OBnumber = @p0 AND deviceID = @p1", "OB-" & device, device)))
     End Sub
@@ -130,10 +155,38 @@ Public Class ServiceTests
         Dim device As String = SignedOn()
         Scalar("INSERT INTO mb_loginTable (deviceID, userID, clientID, areaID, vehicleID, status, loginTime, done) VALUES (@p0, 'CPTR7', 1, 'A2', 'V2', 'Open', getDate(), 0)", device)
         Scalar("INSERT INTO mb_Panic (deviceID, userID, areaID, vehicleID, latitude, longitude, logDate, done) VALUES (@p0, 'CPTR7', 'A2', 'V2', '-26.3', '28.2', getDate(), 0)", device)
+        Scalar("INSERT INTO mb_Messaging (fromUserID, vehicleID, deviceID, message, areaID, sendDate, done, destination, clientID) VALUES ('CPTR7', 'V2', @p0, 'Fish & chips <hot>', 'A2', getDate(), 0, 1, 1)", device)
 
         Assert.NotNull(WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateType = 'LOGIN' AND MobileDevice = @p0", device)))
-        ' logger is on in the service's configuration, so the login is also in its history log
-        Assert.Contains("Log: login recorded by userID CPTR7", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "historyLog.xml")))
+        ' logger is on in the service's configuration, so the login is also in its history log, which
+        ' the service rewrites for each event of the poll
+        Assert.NotNull(WaitFor(Function() If(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "historyLog.xml")).Contains("Log: login recorded by userID CPTR7"), "", Nothing)))
         Assert.Contains("<STATUS>new</STATUS>", WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateType = 'PANIC' AND MobileDevice = @p0", device)))
+        Dim message As New Xml.XmlDocument
+        message.LoadXml(WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateType = 'MESSAGING' AND MobileDevice = @p0", device)))
+        Assert.Equal("Fish & chips <hot>", message.SelectSingleNode("//MSG").InnerText)
+        ' A user with a job
+        Dim patrol As String = SignedOn()
+        Dim user As Integer = CInt(Scalar("INSERT INTO mb_Users (username, jobID) VALUES ('patrol', 7007); SELECT CAST(scope_identity() AS int)"))
+        Scalar("INSERT INTO mb_jobDefinition (jobID, jobName) VALUES (7007, 'Night patrol')")
+        Scalar("INSERT INTO mb_loginTable (deviceID, userID, clientID, areaID, vehicleID, status, loginTime, done) VALUES (@p0, @p1, 1, 'A2', 'V2', 'Open', getDate(), 0)", patrol, CStr(user))
+        Assert.EndsWith("|Night patrol", WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateType = 'LOGIN' AND MobileDevice = @p0", patrol)))
+    End Sub
+
+    <Fact>
+    Public Sub OwnUpdatePollReportsTheLatestLoginAndTheAreaOfAnOverdueBreak()
+        Dim client As Integer = NewClient(), device As String = NewDevice()
+        Scalar("INSERT INTO mb_deviceNumber (deviceID, clientID, status, userID, areaID, vehicleID, done) VALUES (@p0, @p1, 'Open', 'CPTR8', 'A3', 'V3', 0)", device, client)
+        Scalar("INSERT INTO mb_loginTable (deviceID, userID, clientID, areaID, vehicleID, status, loginTime, done) VALUES (@p0, 'CPTR8', @p1, 'A3', 'V3', 'Closed', '2026-01-01 08:00', 1)", device, client)
+        Scalar("INSERT INTO mb_loginTable (deviceID, userID, clientID, areaID, vehicleID, status, loginTime, done) VALUES (@p0, 'CPTR8', @p1, 'A3', 'V3', 'Open', '2026-01-02 08:00', 0)", device, client)
+        Scalar("INSERT INTO mb_Breaks (deviceID, userID, areaID, vehicleID, status, authorisedEnd, done) VALUES (@p0, 'CPTR8', 'A3', 'V3', 'approved', '2026-01-02 09:00', 2)", device)
+        ' The service's own poll of the main database, on the connection string that OnStart sets
+        Dim service As New SimulateLsnService
+        GetType(SimulateLsnService).GetField("mainDBConnString", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(service, "Server=127.0.0.1,14330;Database=mobileEngine;User ID=sa;Password=standin;")
+
+        Dim poll As communication() = service.getUpdateInformation(client, Nothing)
+
+        Assert.Equal(New Date(2026, 1, 2, 8, 0, 0).ToString("dd MMM yyyy HH:mm:ss"), Assert.Single(Items(poll, "log", device, 1)).values(5))
+        Assert.Equal("A3", Assert.Single(Items(poll, "break", device, 4)).values(2))
     End Sub
 End Class
