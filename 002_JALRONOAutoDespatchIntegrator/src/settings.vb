@@ -96,7 +96,7 @@ Module settings
     ''' <param name="val">Value to set the field to</param>
     Public Sub saveSettings(ByVal category As String, ByVal val As String)
         Try
-            ConfigurationManager.AppSettings.Set(category, val)
+            SettingsManager.AddUpdateAppSettings(category, val)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
