@@ -1820,9 +1820,10 @@ Public Class SimulateLsnService
                     ' category.
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader.Close()
+                    If Not reader Is Nothing Then reader.Close()
                 End Try
                 'Check for new login events
                 Dim reader2 As SqlClient.SqlDataReader
@@ -1874,10 +1875,11 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 82, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
 
                 Finally
-                    reader2.Close()
+                    If Not reader2 Is Nothing Then reader2.Close()
                 End Try
                 'Check for Logout events
                 Dim reader3 As SqlClient.SqlDataReader
@@ -1926,9 +1928,10 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 82, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader3.Close()
+                    If Not reader3 Is Nothing Then reader3.Close()
                 End Try
                 'Check for new messages
                 Dim reader4 As SqlClient.SqlDataReader
@@ -1968,9 +1971,10 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 79, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader4.Close()
+                    If Not reader4 Is Nothing Then reader4.Close()
                 End Try
                 'Check for Breaks
                 Dim reader5 As SqlClient.SqlDataReader
@@ -2035,9 +2039,10 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 33, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader5.Close()
+                    If Not reader5 Is Nothing Then reader5.Close()
                 End Try
                 'Check for overdue breaks
                 Dim reader6 As SqlClient.SqlDataReader
@@ -2077,8 +2082,9 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 33, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                 Finally
-                    reader6.Close()
+                    If Not reader6 Is Nothing Then reader6.Close()
                 End Try
                 'Check for Call Me's
                 Dim reader7 As SqlClient.SqlDataReader
@@ -2117,9 +2123,10 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 33, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader7.Close()
+                    If Not reader7 Is Nothing Then reader7.Close()
                 End Try
                 'Check for Heartbeats
                 Dim reader8 As SqlClient.SqlDataReader
@@ -2156,9 +2163,10 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 33, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader8.Close()
+                    If Not reader8 Is Nothing Then reader8.Close()
                 End Try
                 'Check for Broken TCP links
                 Dim reader9 As SqlClient.SqlDataReader
@@ -2191,9 +2199,10 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 33, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader9.Close()
+                    If Not reader9 Is Nothing Then reader9.Close()
                 End Try
                 'Check for New Vehicle Reports
                 Dim reader10 As SqlClient.SqlDataReader
@@ -2228,9 +2237,10 @@ Public Class SimulateLsnService
                     Call errorHandler.logServerError(ex, 143, Nothing)
                     ReDim Preserve instructions(count)
                     instructions(count) = New communication("error", ex.Message & ex.StackTrace, Nothing)
+                    count += 1
                     err = ex.Message
                 Finally
-                    reader10.Close()
+                    If Not reader10 Is Nothing Then reader10.Close()
                 End Try
             Catch ex As Exception
                 Call ErrorLog.Log(ex, "METHOD: GetUpdateInformation")
