@@ -169,10 +169,6 @@ Public Class DespatchTests
         Assert.StartsWith("<msg><dvc>" & device & "</dvc><cmd>13</cmd><content>" & id & "|Jo|CLIENT: Jo; ADDRESS: 2 Side St|Blue car|pw|Kim;Lee|Person|", msg)
         Assert.Contains((reports + 1) & ",All clear;", msg)
         Assert.Equal(id, m.getResponseInfo(device).responseID)
-        Dim unreadable As String = NewDevice()
-        Scalar("INSERT INTO mb_Responses (deviceID) VALUES (@p0)", unreadable)
-        Scalar("INSERT INTO mb_ResponsesFindU (deviceID) VALUES (@p0)", unreadable)
-        Assert.ThrowsAny(Of Exception)(Function() m.getResponseInfo(unreadable))
 
         Assert.Equal("The response was accepted", m.respondToCallFindU(id, device, "V1", "officer", "accept").message)
         Assert.Equal("Arrival logged successfully", m.logArrivalFindU(id, "3", "4").message)

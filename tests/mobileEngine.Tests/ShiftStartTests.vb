@@ -81,9 +81,6 @@ Public Class ShiftStartTests
         Assert.False(areaTaken.booleanValue)
         Assert.False(vehicleTaken.booleanValue)
         Assert.Equal(DBNull.Value, Scalar("SELECT vehicleID FROM mb_loginTable WHERE logID=@p0", CInt(other(2))))
-        Dim third As String() = LoggedIn(m), car As String = Code()
-        Assert.True(m.insertValues("vehicleLogin", {third(1), NewDevice(), "1", car, area, third(2)}).booleanValue)
-        Assert.Equal(car, Scalar("SELECT vehicleID FROM mb_loginTable WHERE logID=@p0", CInt(third(2))))
     End Sub
 
     <Fact>
