@@ -833,16 +833,11 @@ CREATE PROCEDURE mb_GetUpdateDetails @deviceID nvarchar(200), @sectionID int = N
 AS
 BEGIN
   SET NOCOUNT ON
-  IF @sectionID IS NULL
-    SELECT mb_Updates.updateID, mb_Updates.updateType, mb_Updates.updateFile, mb_Updates.updateFileName, mb_Updates.keyName, mb_Updates.keyValue, mb_Updates.restart, mb_Updates.stringLength,
-      mb_deviceUpdate.devUpdtID, mb_deviceUpdate.downloadStringLength FROM mb_Updates
-      INNER JOIN mb_deviceUpdate ON mb_deviceUpdate.updateID = mb_Updates.updateID
-      WHERE mb_deviceUpdate.deviceID = @deviceID AND (mb_deviceUpdate.done = 0 OR mb_deviceUpdate.done = 2)
-  ELSE
-    SELECT mb_Updates.updateID, mb_Updates.updateType, SUBSTRING(mb_Updates.updateFile, (@sectionID - 1) * 20000 + 1, 20000) AS updateFile, mb_Updates.updateFileName, mb_Updates.keyName, mb_Updates.keyValue, mb_Updates.restart, mb_Updates.stringLength,
-      mb_deviceUpdate.devUpdtID, mb_deviceUpdate.downloadStringLength FROM mb_Updates
-      INNER JOIN mb_deviceUpdate ON mb_deviceUpdate.updateID = mb_Updates.updateID
-      WHERE mb_deviceUpdate.deviceID = @deviceID AND (mb_deviceUpdate.done = 0 OR mb_deviceUpdate.done = 2)
+  SELECT mb_Updates.updateID, mb_Updates.updateType, ISNULL(SUBSTRING(mb_Updates.updateFile, (@sectionID - 1) * 20000 + 1, 20000), mb_Updates.updateFile) AS updateFile,
+    mb_Updates.updateFileName, mb_Updates.keyName, mb_Updates.keyValue, mb_Updates.restart, mb_Updates.stringLength,
+    mb_deviceUpdate.devUpdtID, mb_deviceUpdate.downloadStringLength FROM mb_Updates
+    INNER JOIN mb_deviceUpdate ON mb_deviceUpdate.updateID = mb_Updates.updateID
+    WHERE mb_deviceUpdate.deviceID = @deviceID AND (mb_deviceUpdate.done = 0 OR mb_deviceUpdate.done = 2)
 END
 GO
 CREATE PROCEDURE mb_GetSpecificUpdate @deviceID nvarchar(200), @updateID int
