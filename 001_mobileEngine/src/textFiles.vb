@@ -5,17 +5,17 @@ Module textFiles
     Public myDBString As String = Nothing
     Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, ByVal append As Boolean, Optional ByVal ErrInfo As String = "") As Boolean
         Dim bAns As Boolean = False
-        Dim objReader As StreamWriter = Nothing
+        Dim objWriter As StreamWriter = Nothing
         Try
 
-            objReader = New StreamWriter(FullPath, append)
-            objReader.Write(strData)
-            objReader.Close()
+            objWriter = New StreamWriter(FullPath, append)
+            objWriter.Write(strData)
+            objWriter.Close()
             bAns = True
 
         Catch Ex As Exception
             Try
-                If Not objReader Is Nothing Then objReader.Close()
+                If Not objWriter Is Nothing Then objWriter.Close()
             Catch
             End Try
         End Try
