@@ -191,12 +191,12 @@ Partial Public Class mobile
             db.ExecuteNonQuery(dbComm)
 
             'create output
-            SendCallMe = New boolMessage(True, "The Call Me request was successfully lodged")
+            sendCallMe = New boolMessage(True, "The Call Me request was successfully lodged")
 
 
         Catch ex As Exception
             Call logServerError(ex, 5084, "SendPleaseCallMe. deviceID=" & deviceID)
-            SendCallMe = New boolMessage(False, ex.Message)
+            sendCallMe = New boolMessage(False, ex.Message)
 
         Finally
 

@@ -155,7 +155,7 @@ Partial Public Class mobile
             db.ExecuteNonQuery(cmd)
             Return New boolMessage(True, "Successfully logged out")
         Catch ex As Exception
-            logOut = New boolMessage(False, ex.Message)
+            logout = New boolMessage(False, ex.Message)
             errorHandler.logServerError(ex, 41, Nothing)
         Finally
             If (Not IsNothing(cmd)) Then

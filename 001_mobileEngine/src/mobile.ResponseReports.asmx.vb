@@ -401,10 +401,10 @@ Partial Public Class mobile
             db.ExecuteNonQuery(dbCommand)
             retValue = CInt(db.GetParameterValue(dbCommand, "retInt"))
             msg = CStr(db.GetParameterValue(dbCommand, "retStr"))
-            logArrivalFIndU = New boolMessage(True, msg)
+            logArrivalFindU = New boolMessage(True, msg)
 
         Catch ex As Exception
-            logArrivalFIndU = New boolMessage(False, ex.Message)
+            logArrivalFindU = New boolMessage(False, ex.Message)
             Call logServerError(ex, 50103, "logArrival. responseID=" & responseID & "; msg=" & msg)
         Finally
             If Not IsNothing(dbCommand) Then
