@@ -172,26 +172,26 @@ Partial Public Class mobile
     <WebMethod()> _
     Public Function logOut_old(ByVal userID As String, ByVal deviceID As String, ByVal vehicleID As String) As boolMessage
         Dim conn As SqlClient.SqlConnection = Nothing
-        Dim db As SqlClient.SqlCommand = Nothing
+        Dim cmd As SqlClient.SqlCommand = Nothing
         Try
             conn = New SqlClient.SqlConnection(Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
             conn.Open()
-            db = New SqlClient.SqlCommand("UPDATE mb_loginTable SET status='Closed', logoutTime=getDate(), done=0 WHERE logID=(SELECT TOP 1 logID FROM mb_loginTable NOLOCK WHERE deviceID=@deviceID ORDER BY loginTime DESC)", conn)
-            db.Parameters.AddWithValue("@deviceID", If(deviceID, ""))
-            db.ExecuteNonQuery()
-            db.Dispose()
-            db = New SqlClient.SqlCommand("UPDATE mb_deviceNumber SET status='Closed', done=0 WHERE (deviceID=@deviceID);", conn)
-            db.Parameters.AddWithValue("@deviceID", If(deviceID, ""))
-            db.ExecuteNonQuery()
-            db.Dispose()
+            cmd = New SqlClient.SqlCommand("UPDATE mb_loginTable SET status='Closed', logoutTime=getDate(), done=0 WHERE logID=(SELECT TOP 1 logID FROM mb_loginTable NOLOCK WHERE deviceID=@deviceID ORDER BY loginTime DESC)", conn)
+            cmd.Parameters.AddWithValue("@deviceID", If(deviceID, ""))
+            cmd.ExecuteNonQuery()
+            cmd.Dispose()
+            cmd = New SqlClient.SqlCommand("UPDATE mb_deviceNumber SET status='Closed', done=0 WHERE (deviceID=@deviceID);", conn)
+            cmd.Parameters.AddWithValue("@deviceID", If(deviceID, ""))
+            cmd.ExecuteNonQuery()
+            cmd.Dispose()
             Return New boolMessage(True, "Successfully logged out")
         Catch ex As Exception
             logOut_old = New boolMessage(False, ex.Message)
             errorHandler.logServerError(ex, 41, Nothing)
         Finally
-            If Not IsNothing(db) Then
-                db.Dispose()
-                db = Nothing
+            If Not IsNothing(cmd) Then
+                cmd.Dispose()
+                cmd = Nothing
             End If
             If Not IsNothing(conn) Then
                 conn.Close()
