@@ -184,9 +184,8 @@ Partial Public Class mobile
                                                            .userGrade = userGrade}
 
                             Catch ex As Exception
-                                Dim tmpmessage As New boolMessage(False, ex.Message)
                                 errorHandler.logServerError(ex, 41)
-                                Return New loginItem(False, "The user was not logged in due to a system error. Please try and login again: " & tmpmessage.message, 0, Nothing, clientID, 0, 1)
+                                Return New loginItem(False, "The user was not logged in due to a system error. Please try and login again: " & ex.Message, 0, Nothing, clientID, 0, 1)
                             Finally
 
                                 If IsNothing(sqlCommandSP) = False Then
@@ -395,9 +394,8 @@ Partial Public Class mobile
             mySqlConn.Dispose()
 
         Catch ex As Exception
-            Dim tmpError As New boolMessage(False, ex.Message)
             errorHandler.logServerError(ex, 9)
-            Return tmpError
+            Return New boolMessage(False, ex.Message)
         End Try
 
     End Function
