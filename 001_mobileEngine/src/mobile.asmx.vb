@@ -654,7 +654,7 @@ Partial Public Class mobile
             objxmlout.BaseStream.Position = 0
             DocMemStr.Position = 0
 
-            'Move the contents to a byte array (read at once: a web service has no window messages to pump while waiting)
+            'Move the contents to a byte array
             DocMemStr.Read(arrImage, 0, DocMemStr.Length)
             System.Threading.Thread.Sleep(100)
 
