@@ -286,7 +286,6 @@ Partial Public Class mobile
 
     <WebMethod()> _
     Function sendEmail(ByVal docID As Integer, ByVal taskID As Integer) As boolMessage
-        Dim bGood As Boolean = True
         Dim fileData As Byte()
         Dim returnMessage As boolMessage
         Dim sendUserID As String = Nothing
@@ -377,7 +376,7 @@ Partial Public Class mobile
         Try
             Dim sqlString As String = Nothing
             Select Case returnMessage.booleanValue
-                Case bGood
+                Case True
                     sqlString = "UPDATE mb_Tasks SET taskComplete=1, completeDate=getDate() WHERE taskID=" & taskID
                 Case False
                     sqlString = "UPDATE mb_Tasks SET taskComplete=-1, completeDate=getDate() WHERE taskID=" & taskID
