@@ -514,7 +514,6 @@ Partial Public Class mobile
 
     <WebMethod()> _
     Function sendPanic(ByVal userID As String, ByVal deviceID As String, ByVal latitude As String, ByVal longitude As String, ByVal vehicleID As String, ByVal address As String, ByVal areaID As String) As boolMessage
-        Dim rtn As New boolMessage(False, Nothing)
         Dim db As Database = Nothing
         Dim cmd As DbCommand = Nothing
         Try
@@ -529,12 +528,10 @@ Partial Public Class mobile
             db.AddInParameter(cmd, "longitude", DbType.String, longitude)
             db.AddOutParameter(cmd, "panicID", DbType.Int32, -1)
             db.ExecuteNonQuery(cmd)
-            rtn = New boolMessage(True, db.GetParameterValue(cmd, "panicID"))
-            Return rtn
+            Return New boolMessage(True, db.GetParameterValue(cmd, "panicID"))
         Catch ex As Exception
             errorHandler.logServerError(ex, 14, "userID=" & userID & "; deviceID=" & deviceID & "; vehicleID=" & vehicleID & "; areaID=" & areaID & ";address=" & address)
-            rtn = New boolMessage(False, 0)
-            Return rtn
+            Return New boolMessage(False, 0)
         Finally
             If (Not IsNothing(cmd)) Then
                 cmd.Dispose()
