@@ -397,7 +397,6 @@ Partial Public Class mobile
         SPparam5(3) = New SqlParameter("connStr", SqlDbType.VarChar, -1, ParameterDirection.Output, True, CType(10, Byte), CType(0, Byte), Nothing, DataRowVersion.Current, Nothing)
 
 
-        Dim dsGetCountries As New DataSet
         ExecuteSP("getListenerInstance", SPparam5, System.Configuration.ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
 
         Return SPparam5(3).Value
