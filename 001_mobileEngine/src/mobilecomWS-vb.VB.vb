@@ -246,7 +246,7 @@ Public Class loginItem
         succLogin = False
         logMsg = Nothing
         ' The user ID defaults to the string "0", not Nothing.
-        usrID = CType(0, String)
+        usrID = "0"
         client_ID = Nothing
         usrFile = Nothing
         logID = Nothing
@@ -1278,7 +1278,7 @@ Public Class responseInfo
         endTm = Nothing
         clientCod = Nothing
         ' The device ID defaults to the string "0", not Nothing.
-        devID = CType(0, String)
+        devID = "0"
 
     End Sub
 
