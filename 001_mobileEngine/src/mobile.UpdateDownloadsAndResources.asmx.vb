@@ -104,7 +104,6 @@ Partial Public Class mobile
         ' here we get the section data for the update file
         Dim db As Database = Nothing
         Dim cmd As DbCommand = Nothing
-        Dim sectionStr As String
         Try
             db = DatabaseFactory.CreateDatabase()
             cmd = db.GetStoredProcCommand("mb_GetSection")
@@ -112,8 +111,7 @@ Partial Public Class mobile
             ' Integer.
             db.AddInParameter(cmd, "sectionID", DbType.String, sectionID)
             db.AddInParameter(cmd, "deviceID", DbType.String, deviceID)
-            sectionStr = Convert.ToString(db.ExecuteScalar(cmd))
-            Return sectionStr
+            Return Convert.ToString(db.ExecuteScalar(cmd))
         Catch ex As Exception
             Throw ex
         Finally
@@ -744,8 +742,7 @@ Partial Public Class mobile
                 Try
                     result(15) = dr_resource("Picture")
                 Catch ex As Exception
-                    Dim PhotoData As String = ""
-                    result(15) = PhotoData
+                    result(15) = ""
                 End Try
 
             Else
