@@ -29,8 +29,7 @@ Partial Public Class mobile
             ' same as on error.
             If rdJob.HasRows = True Then
                 rdJob.Read()
-                Dim jobname As String = rdJob.Item("jobName")
-                getJobName = jobname
+                getJobName = rdJob.Item("jobName")
             End If
             rdJob.Close()
             cmdJob.Dispose()
