@@ -77,11 +77,10 @@ Partial Public Class mobile
                             comm2.ExecuteNonQuery()
                             comm2.Dispose()
 
-                            Dim key As String = "ADRES"
-                            Dim value As String = "TRAN"
-                            Dim devID As String = rdr.Item("responseID")
-                            Dim param As String = deviceID
-                            Call ADLHEventLog(devID, key, value, param)
+                            Dim eventCode As String = "ADRES"
+                            Dim eventResult As String = "TRAN"
+                            Dim linkID As String = rdr.Item("responseID")
+                            Call ADLHEventLog(linkID, eventCode, eventResult, deviceID)
                         Catch ex As Exception
                             logServerError(ex, 9001)
                             Dim q2 As String = "UPDATE mb_Responses SET transmitTime=getDate(), done=-1 WHERE responseID=@responseID"
