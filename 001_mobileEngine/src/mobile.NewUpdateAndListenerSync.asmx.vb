@@ -435,7 +435,7 @@ Partial Public Class mobile
         Dim sqlConn As SqlConnection = Nothing
         Dim status As String = Nothing
         Dim report As String
-        Dim sstatus As New DateTime
+        Dim statusTime As New DateTime
         Dim lat, [long] As String
         Try
             sqlConn = New SqlClient.SqlConnection(ConfigurationManager.ConnectionStrings("mainDBConnString").ToString)
@@ -460,35 +460,35 @@ Partial Public Class mobile
                 ' premises" becomes "arrived".
                 Select Case reader("status")
                     Case "en route"
-                        sstatus = CDate(reader("startTime"))
+                        statusTime = CDate(reader("startTime"))
                         lat = reader("latitude")
                         [long] = reader("longitude")
                         status = "accepted"
                     Case "On client premises"
-                        sstatus = CDate(reader("arriveTime"))
+                        statusTime = CDate(reader("arriveTime"))
                         lat = reader("arriveLat")
                         [long] = reader("arriveLong")
                         status = "arrived"
                     ' A closed response reports the arrival coordinates with the end time, while
                     ' declined and cancelled report the starting coordinates.
                     Case "closed"
-                        sstatus = CDate(reader("endTime"))
+                        statusTime = CDate(reader("endTime"))
                         lat = reader("arriveLat")
                         [long] = reader("arriveLong")
                         status = "closed"
                     Case "declined"
-                        sstatus = CDate(reader("endTime"))
+                        statusTime = CDate(reader("endTime"))
                         lat = reader("latitude")
                         [long] = reader("longitude")
                         status = "declined"
                     Case "cancelled"
-                        sstatus = CDate(reader("endTime"))
+                        statusTime = CDate(reader("endTime"))
                         lat = reader("latitude")
                         [long] = reader("longitude")
                         status = "cancelled"
                 End Select
                 ' responseID is sent as notifyID and listenerID as OBNumber.
-                updateResponseStatus(reader("responseID"), reader("listenerID"), reader("deviceID"), status, formatDate(sstatus), lat, [long], reader("barcode"), report)
+                updateResponseStatus(reader("responseID"), reader("listenerID"), reader("deviceID"), status, formatDate(statusTime), lat, [long], reader("barcode"), report)
             End If
         Catch ex As Exception
             ' Errors are logged under code 95 and not rethrown.
