@@ -144,7 +144,7 @@ Public Class testInterface
     End Sub
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
 
-        Dim iNote As Integer = 0
+        Dim iNoCorrect As Integer = 0
 
         ' CInt throws on empty or non-numeric text; the box defaults to 1000.
         Dim iNoIterations As Integer = CInt(TextBox6.Text.Trim)
@@ -180,7 +180,7 @@ Public Class testInterface
 
             ' Mid is 1-based, so this tests the ninth character of the first line; an empty file
             ' leaves strLine as Nothing and is not counted.
-            If Mid(strLine, 9, 1) = "r" Then iNote += 1
+            If Mid(strLine, 9, 1) = "r" Then iNoCorrect += 1
 
             sr.Close()
         Next
@@ -189,7 +189,7 @@ Public Class testInterface
         ' is taken before the read-back loop.
         Dim decNoSec As Decimal = DateDiff(DateInterval.Second, dateStart, dateEnd)
         Dim decAverage As Decimal = decNoSec / iNoIterations
-        MsgBox("Completed." & vbNewLine & vbNewLine & "Application info:" & vbNewLine & "No. correct renditions = " & iNote & "/" & iNoIterations & vbNewLine & _
+        MsgBox("Completed." & vbNewLine & vbNewLine & "Application info:" & vbNewLine & "No. correct renditions = " & iNoCorrect & "/" & iNoIterations & vbNewLine & _
                "Time to complete: " & Math.Round(decNoSec, 2) & " sec" & vbNewLine & _
                "Average file processing time: " & Math.Round(decAverage, 4) & "sec/file", MsgBoxStyle.Information, "Successful renditions")
 
