@@ -277,10 +277,10 @@ Public Class SimulateLsnService
         Try
 
             updateTimer.Change(Timeout.Infinite, Timeout.Infinite)
-            Dim baseline As DAL = New DAL()
+            Dim dal As DAL = New DAL()
             Dim ds As DataSet = New DataSet
 
-            ds = baseline.getListenerUpdateInformation
+            ds = dal.getListenerUpdateInformation
 
             Dim xml As String = ds.GetXml
             ' The data is sent only when the DAL returns at least one table.
@@ -308,14 +308,14 @@ Public Class SimulateLsnService
         Dim sqlParam As System.Data.SqlClient.SqlParameter
         Dim ds As DataSet = New DataSet
         Dim notifyID = 0
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
 
         Try
             ' Each timer callback stops its own timer on entry and re-arms it in Finally. A slow
             ' poll therefore never overlaps the next run of the same callback.
             listenerTimer.Change(Timeout.Infinite, Timeout.Infinite)
             '*****GET LISTENER NOTIFICATIONS******
-            ds = baseline.checkListener(CType(System.Configuration.ConfigurationManager.AppSettings("clientID").ToString, Integer))
+            ds = dal.checkListener(CType(System.Configuration.ConfigurationManager.AppSettings("clientID").ToString, Integer))
 
             If ds.Tables.Count > 0 Then
 
@@ -388,10 +388,10 @@ Public Class SimulateLsnService
 
         Dim ds As DataSet = New DataSet
         Dim m As mobileEngine.mobile = New mobileEngine.mobile()
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
 
         Try
-            ds = baseline.getListenerDetail(notifyID, mobileDevice)
+            ds = dal.getListenerDetail(notifyID, mobileDevice)
             If ds.Tables.Count > 0 Then
                 Dim drarray() As DataRow
                 drarray = ds.Tables(0).Select()
@@ -489,7 +489,7 @@ Public Class SimulateLsnService
                         [string] += "<longitude></longitude>"
                         [string] += "<barcode></barcode>"
                         [string] += "<report>" & remoteCode & "</report></DESPATCH>"
-                        Call baseline.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
                     Else
 
 
@@ -505,7 +505,7 @@ Public Class SimulateLsnService
                         [string] += "<report></report></DESPATCH>"
 
 
-                        Call baseline.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
                     End If
                 Next
             End If
@@ -526,7 +526,7 @@ Public Class SimulateLsnService
                 [string] += "<BARCODE></BARCODE>"
                 [string] += "<REPORT>" & ex.Message & "</REPORT></DESPATCH>"
 
-                Call baseline.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
 
                 Call errorHandler.logServerError(ex, 2000, "deviceID: " & mobileDevice & "; OBnumber: " & OBnumber)
             End If
@@ -551,8 +551,8 @@ Public Class SimulateLsnService
     Private Sub SendUserProfiletoDB(ByVal OBNumber As String, ByVal DeviceID As String)
 
         Try
-            Dim baseline As DAL = New DAL
-            Dim ds As DataSet = baseline.getUserProfiletoDB(OBNumber, DeviceID)
+            Dim dal As DAL = New DAL
+            Dim ds As DataSet = dal.getUserProfiletoDB(OBNumber, DeviceID)
 
             If Not IsNothing(ds) Then
                 Dim drarray() As DataRow
@@ -580,10 +580,10 @@ Public Class SimulateLsnService
 
         Dim ds As DataSet = New DataSet
         Dim m As mobileEngine.mobile = New mobileEngine.mobile()
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
 
         Try
-            ds = baseline.getListenerDetail(notifyID, mobileDevice)
+            ds = dal.getListenerDetail(notifyID, mobileDevice)
             If ds.Tables.Count > 0 Then
                 Dim drarray() As DataRow
                 drarray = ds.Tables(0).Select(Nothing)
@@ -612,7 +612,7 @@ Public Class SimulateLsnService
                         [string] += "<longitude></longitude>"
                         [string] += "<barcode></barcode>"
                         [string] += "<report>" & remoteCode & "</report></DESPATCH>"
-                        Call baseline.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
                     Else
 
 
@@ -628,7 +628,7 @@ Public Class SimulateLsnService
                         [string] += "<report></report></DESPATCH>"
 
 
-                        Call baseline.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
                     End If
 
                 Next
@@ -649,7 +649,7 @@ Public Class SimulateLsnService
 
 
             ' UCase converts the whole document, element names and error text alike.
-            Call baseline.updateListener(mobileDevice, "UPDATE OB STATUS", UCase([string]))
+            Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", UCase([string]))
 
             Call errorHandler.logServerError(ex, 2009, "cancelDespatch: deviceID=" & mobileDevice & "; OBNumber=" & OBnumber & "; NotifyID=" & notifyID)
         Finally
@@ -854,9 +854,9 @@ Public Class SimulateLsnService
         Dim ds As DataSet = New DataSet
         'LOGS A MESSAGE SENT FROM THE LISTENER
         Dim m As mobileEngine.mobile = New mobileEngine.mobile
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
         Try
-            ds = baseline.getListenerDetail(notifyID, mobileDevice)
+            ds = dal.getListenerDetail(notifyID, mobileDevice)
             If ds.Tables.Count > 0 Then
                 Dim drarray() As DataRow
                 drarray = ds.Tables(0).Select()
@@ -916,9 +916,9 @@ Public Class SimulateLsnService
     Private Sub logBreak(ByVal notifyID As Integer, ByVal mobileDevice As String)
         Dim ds As DataSet = New DataSet
         Dim m As mobileEngine.mobile = New mobileEngine.mobile
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
         Try
-            ds = baseline.getListenerDetail(notifyID, mobileDevice)
+            ds = dal.getListenerDetail(notifyID, mobileDevice)
             If ds.Tables.Count > 0 Then
                 Dim drarray() As DataRow
                 drarray = ds.Tables(0).Select()
@@ -967,10 +967,10 @@ Public Class SimulateLsnService
     ''' </summary>
     Private Sub cancelPanic(ByVal notifyID As Integer, ByVal mobileDevice As String)
         Dim ds As DataSet = New DataSet
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
         Dim m As mobileEngine.mobile = New mobileEngine.mobile
         Try
-            ds = baseline.getListenerDetail(notifyID, mobileDevice)
+            ds = dal.getListenerDetail(notifyID, mobileDevice)
             If ds.Tables.Count > 0 Then
                 Dim drarray() As DataRow
                 drarray = ds.Tables(0).Select()
@@ -999,12 +999,12 @@ Public Class SimulateLsnService
     ''' and vehicle from the row, and any other status is ignored.
     ''' </summary>
     Private Sub changeDeviceStatus(ByVal notifyID As Integer, ByVal mobileDevice As String)
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
         Dim m As mobileEngine.mobile = New mobileEngine.mobile
         Dim ds As DataSet = New DataSet
 
         Try
-            ds = baseline.getListenerDetail(notifyID, mobileDevice)
+            ds = dal.getListenerDetail(notifyID, mobileDevice)
             If ds.Tables.Count > 0 Then
                 Dim drarray() As DataRow
                 drarray = ds.Tables(0).Select()
@@ -1033,8 +1033,8 @@ Public Class SimulateLsnService
             If Not IsNothing(m) Then
                 m = Nothing
             End If
-            If Not IsNothing(baseline) Then
-                baseline = Nothing
+            If Not IsNothing(dal) Then
+                dal = Nothing
             End If
 
         End Try
@@ -1045,13 +1045,13 @@ Public Class SimulateLsnService
     ''' Signs the notification's device out of the area named in the detail row.
     ''' </summary>
     Private Sub resetArea(ByVal notifyID As Integer, ByVal mobileDevice As String)
-        Dim baseline As DAL = New DAL
+        Dim dal As DAL = New DAL
         Dim m As mobileEngine.mobile = New mobileEngine.mobile
         Dim ds As DataSet = New DataSet
 
         Dim areaCode As String = Nothing
         Try
-            ds = baseline.getListenerDetail(notifyID, mobileDevice)
+            ds = dal.getListenerDetail(notifyID, mobileDevice)
             If ds.Tables.Count > 0 Then
                 Dim drarray() As DataRow
                 drarray = ds.Tables(0).Select
@@ -1076,8 +1076,8 @@ Public Class SimulateLsnService
             If Not IsNothing(m) Then
                 m = Nothing
             End If
-            If Not IsNothing(baseline) Then
-                baseline = Nothing
+            If Not IsNothing(dal) Then
+                dal = Nothing
             End If
 
 
@@ -1090,8 +1090,8 @@ Public Class SimulateLsnService
     ''' </summary>
     Private Sub sendVehicleReport(ByVal reportStr As String, ByVal deviceID As String)
         Try
-            Dim baseline As DAL = New DAL
-            baseline.updateListener(deviceID, "SHIFT CHANGE", reportStr)
+            Dim dal As DAL = New DAL
+            dal.updateListener(deviceID, "SHIFT CHANGE", reportStr)
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: SendVehicleReport")
             Call errorHandler.logServerError(ex, 2008, "sendVehicleReport: deviceID=" & deviceID & "; reportStr=" & reportStr)
@@ -1101,8 +1101,8 @@ Public Class SimulateLsnService
 
     Private Sub sendIPAddresstoListener(ByVal deviceID As String, ByVal IPAddress As String)
         Try
-            Dim baseline As DAL = New DAL
-            baseline.sendIPAddresstoListener(deviceID, IPAddress)
+            Dim dal As DAL = New DAL
+            dal.sendIPAddresstoListener(deviceID, IPAddress)
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: SendIpAddressToListener")
             Call errorHandler.logServerError(ex, 20088, "sendIPAddresstoListener: deviceID=" & deviceID & "; IPAddress=" & IPAddress)
@@ -1146,7 +1146,7 @@ Public Class SimulateLsnService
     Private Sub updateResponseStatus(ByVal notifyID As String, ByVal OBNumber As String, ByVal mobileDevice As String, ByVal status As String, ByVal sendDate As String, ByVal latitude As String, ByVal longitude As String, ByVal barcode As String, ByVal report As String)
         Try
 
-            Dim db As DAL = New DAL
+            Dim dal As DAL = New DAL
             Dim reportString As String = "<FEEDBACK>"
             If report = Nothing Then
                 reportString += "<ACCESS></ACCESS><COMMS></COMMS><KEYHOLDER></KEYHOLDER><PASSWORD></PASSWORD><REPORTTEXT></REPORTTEXT><REPORTCODE></REPORTCODE>"
@@ -1165,7 +1165,7 @@ Public Class SimulateLsnService
             updateStr += "<BARCODE>" & barcode & "</BARCODE>"
             updateStr += "<REPORT>" & UCase(reportString) & "</REPORT></DESPATCH>"
 
-            db.updateListener(mobileDevice, "UPDATE OB STATUS", updateStr)
+            dal.updateListener(mobileDevice, "UPDATE OB STATUS", updateStr)
 
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: UpdateResponseStatus")
@@ -1523,7 +1523,7 @@ Public Class SimulateLsnService
     ''' </summary>
     Private Sub updateCommunication(ByVal commType As String, ByVal status As String, ByVal id As Integer, ByVal deviceName As String, ByVal userCode As String, ByVal vehicleCode As String, ByVal areaCode As String, ByVal latitude As String, ByVal longitude As String, ByVal sendDate As String, ByVal msg As String, ByVal breakTime As Integer)
         Try
-            Dim baseline As DAL = New DAL
+            Dim dal As DAL = New DAL
             Dim strXML As String = "<COMMUNICATION>"
             strXML += "<COMMTYPE>" & commType & "</COMMTYPE>"
             strXML += "<STATUS>" & status & "</STATUS>"
@@ -1538,7 +1538,7 @@ Public Class SimulateLsnService
             strXML += "<MSG>" & System.Security.SecurityElement.Escape(msg) & "</MSG>"
             strXML += "<BREAKTIME>" & breakTime & "</BREAKTIME>"
             strXML += "</COMMUNICATION>"
-            baseline.updateListener(deviceName, commType, strXML)
+            dal.updateListener(deviceName, commType, strXML)
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: UpdateCommunication")
             Call errorHandler.logServerError(ex, 2016, "updateCommunication. deviceID=" & deviceName & "; User code=" & userCode & "; commType=" & commType)
