@@ -477,35 +477,35 @@ Public Class SimulateLsnService
                     ' report. Both are sent as 'UPDATE OB STATUS' for the notification's device,
                     ' while the document itself names the row's DeviceName.
                     If remoteSecure = False Then
-                        Dim [string] = "<DESPATCH>"
-                        [string] += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
-                        [string] += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>failed</Status>"
+                        Dim updateDoc = "<DESPATCH>"
+                        updateDoc += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
+                        updateDoc += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>failed</Status>"
                         ' Now is turned into text and parsed back under the same culture, which
                         ' gives the listener its fixed date layout.
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report>" & remoteCode & "</report></DESPATCH>"
-                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report>" & remoteCode & "</report></DESPATCH>"
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", updateDoc)
                     Else
 
 
-                        Dim [string] = "<DESPATCH>"
-                        [string] += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
-                        [string] += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>logged</Status>"
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report></report></DESPATCH>"
+                        Dim updateDoc = "<DESPATCH>"
+                        updateDoc += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
+                        updateDoc += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>logged</Status>"
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report></report></DESPATCH>"
 
 
-                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", updateDoc)
                     End If
                 Next
             End If
@@ -515,18 +515,18 @@ Public Class SimulateLsnService
             ' status goes to the listener and no server error is raised.
             If InStr(ex.Message, "Column 'AlarmType' does not belong to table NOTIFYDETAIL") > 0 Then
             Else
-                Dim [string] = "<DESPATCH>"
-                [string] += "<NOTIFYID>" & notifyID & "</NOTIFYID>"
-                [string] += "<OBNUMBER>" & OBnumber & "</OBNUMBER>"
-                [string] += "<MOBILEDEVICE>" & mobileDevice & "</MOBILEDEVICE>"
-                [string] += "<STATUS>failed</STATUS>"
-                [string] += "<SENDDATE>" & formatDate(Now.ToString) & "</SENDDATE>"
-                [string] += "<LATITUDE></LATITUDE>"
-                [string] += "<LONGITUDE></LONGITUDE>"
-                [string] += "<BARCODE></BARCODE>"
-                [string] += "<REPORT>" & ex.Message & "</REPORT></DESPATCH>"
+                Dim updateDoc = "<DESPATCH>"
+                updateDoc += "<NOTIFYID>" & notifyID & "</NOTIFYID>"
+                updateDoc += "<OBNUMBER>" & OBnumber & "</OBNUMBER>"
+                updateDoc += "<MOBILEDEVICE>" & mobileDevice & "</MOBILEDEVICE>"
+                updateDoc += "<STATUS>failed</STATUS>"
+                updateDoc += "<SENDDATE>" & formatDate(Now.ToString) & "</SENDDATE>"
+                updateDoc += "<LATITUDE></LATITUDE>"
+                updateDoc += "<LONGITUDE></LONGITUDE>"
+                updateDoc += "<BARCODE></BARCODE>"
+                updateDoc += "<REPORT>" & ex.Message & "</REPORT></DESPATCH>"
 
-                Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", updateDoc)
 
                 Call errorHandler.logServerError(ex, 2000, "deviceID: " & mobileDevice & "; OBnumber: " & OBnumber)
             End If
@@ -602,33 +602,33 @@ Public Class SimulateLsnService
                         End With
                     End If
                     If remoteSecure = False Then
-                        Dim [string] = "<DESPATCH>"
-                        [string] += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
-                        [string] += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>failed</Status>"
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report>" & remoteCode & "</report></DESPATCH>"
-                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        Dim updateDoc = "<DESPATCH>"
+                        updateDoc += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
+                        updateDoc += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>failed</Status>"
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report>" & remoteCode & "</report></DESPATCH>"
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", updateDoc)
                     Else
 
 
-                        Dim [string] = "<DESPATCH>"
-                        [string] += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
-                        [string] += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>logged</Status>"
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report></report></DESPATCH>"
+                        Dim updateDoc = "<DESPATCH>"
+                        updateDoc += "<NotifyId>" & drarray(v)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<OBNumber>" & drarray(v)("OBNumber").ToString & "</OBNumber>"
+                        updateDoc += "<MobileDevice>" & drarray(v)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>logged</Status>"
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report></report></DESPATCH>"
 
 
-                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", [string])
+                        Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", updateDoc)
                     End If
 
                 Next
@@ -636,20 +636,20 @@ Public Class SimulateLsnService
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: CancelDespatch")
 
-            Dim [string] = "<DESPATCH>"
-            [string] += "<NotifyId>" & notifyID & "</NotifyId>"
-            [string] += "<OBNumber>" & OBnumber & "</OBNumber>"
-            [string] += "<MobileDevice>" & mobileDevice & "</MobileDevice>"
-            [string] += "<Status>failed</Status>"
-            [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-            [string] += "<latitude></latitude>"
-            [string] += "<longitude></longitude>"
-            [string] += "<barcode></barcode>"
-            [string] += "<report>" & ex.Message & "</report></DESPATCH>"
+            Dim updateDoc = "<DESPATCH>"
+            updateDoc += "<NotifyId>" & notifyID & "</NotifyId>"
+            updateDoc += "<OBNumber>" & OBnumber & "</OBNumber>"
+            updateDoc += "<MobileDevice>" & mobileDevice & "</MobileDevice>"
+            updateDoc += "<Status>failed</Status>"
+            updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+            updateDoc += "<latitude></latitude>"
+            updateDoc += "<longitude></longitude>"
+            updateDoc += "<barcode></barcode>"
+            updateDoc += "<report>" & ex.Message & "</report></DESPATCH>"
 
 
             ' UCase converts the whole document, element names and error text alike.
-            Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", UCase([string]))
+            Call dal.updateListener(mobileDevice, "UPDATE OB STATUS", UCase(updateDoc))
 
             Call errorHandler.logServerError(ex, 2009, "cancelDespatch: deviceID=" & mobileDevice & "; OBNumber=" & OBnumber & "; NotifyID=" & notifyID)
         Finally
@@ -708,32 +708,32 @@ Public Class SimulateLsnService
                 ' says. logTest does the same.
                 With m.logTechCall(dr(0)("deviceName").ToString, scheduleDate, dr(0)("address").ToString, dr(0)("FaultType").ToString, CType(dr(0)("JobLink").ToString, Integer), notes, dr(0)("Latitude").ToString, dr(0)("Longitude").ToString, dr(0)("Barcode").ToString, dr(0)("CustCode").ToString)
                     If Not .booleanValue Then
-                        Dim [string] = "<TECHCALL>"
-                        [string] += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
-                        [string] += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>failed</Status>"
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report></report></TECHCALL>"
+                        Dim updateDoc = "<TECHCALL>"
+                        updateDoc += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
+                        updateDoc += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>failed</Status>"
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report></report></TECHCALL>"
 
-                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, [string])
+                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, updateDoc)
                         QueryExecuter("USP_MB_UPDATESERVICESTATUS", params)
                     Else
-                        Dim [string] = "<TECHCALL>"
-                        [string] += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
-                        [string] += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>logged</Status>"
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report></report></TECHCALL>"
+                        Dim updateDoc = "<TECHCALL>"
+                        updateDoc += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
+                        updateDoc += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>logged</Status>"
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report></report></TECHCALL>"
 
-                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, [string])
+                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, updateDoc)
                         QueryExecuter("USP_MB_UPDATESERVICESTATUS", params)
                     End If
                 End With
@@ -743,18 +743,18 @@ Public Class SimulateLsnService
 
             ' If the failure happened before they were read, apptID, techCallID and deviceID still
             ' hold 0, 0 and Nothing, so the failed status may name no job.
-            Dim [string] = "<TECHCALL>"
-            [string] += "<NotifyId>" & apptID & "</NotifyId>"
-            [string] += "<JobLink>" & techCallID & "</JobLink>"
-            [string] += "<MobileDevice>" & deviceID & "</MobileDevice>"
-            [string] += "<Status>failed</Status>"
-            [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-            [string] += "<latitude></latitude>"
-            [string] += "<longitude></longitude>"
-            [string] += "<barcode></barcode>"
-            [string] += "<report></report></TECHCALL>"
+            Dim updateDoc = "<TECHCALL>"
+            updateDoc += "<NotifyId>" & apptID & "</NotifyId>"
+            updateDoc += "<JobLink>" & techCallID & "</JobLink>"
+            updateDoc += "<MobileDevice>" & deviceID & "</MobileDevice>"
+            updateDoc += "<Status>failed</Status>"
+            updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+            updateDoc += "<latitude></latitude>"
+            updateDoc += "<longitude></longitude>"
+            updateDoc += "<barcode></barcode>"
+            updateDoc += "<report></report></TECHCALL>"
 
-            params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, [string])
+            params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, updateDoc)
             QueryExecuter("USP_MB_UPDATESERVICESTATUS", params)
             Call errorHandler.logServerError(ex, 2007, "logTechCall: notifyID=" & apptID & ";deviceID=" & deviceID)
 
@@ -795,32 +795,32 @@ Public Class SimulateLsnService
 
                     Dim params(0) As System.Data.SqlClient.SqlParameter
                     If Not .booleanValue Then
-                        Dim [string] = "<TECHCALL>"
-                        [string] += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
-                        [string] += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>failed</Status>"
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report></report></TECHCALL>"
+                        Dim updateDoc = "<TECHCALL>"
+                        updateDoc += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
+                        updateDoc += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>failed</Status>"
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report></report></TECHCALL>"
 
-                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, [string])
+                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, updateDoc)
                         QueryExecuter("USP_MB_UPDATESERVICESTATUS", params)
                     Else
-                        Dim [string] = "<TECHCALL>"
-                        [string] += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
-                        [string] += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
-                        [string] += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
-                        [string] += "<Status>logged</Status>"
-                        [string] += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
-                        [string] += "<latitude></latitude>"
-                        [string] += "<longitude></longitude>"
-                        [string] += "<barcode></barcode>"
-                        [string] += "<report></report></TECHCALL>"
+                        Dim updateDoc = "<TECHCALL>"
+                        updateDoc += "<NotifyId>" & dr(0)("NotifyId").ToString & "</NotifyId>"
+                        updateDoc += "<JobLink>" & dr(0)("JobLink").ToString & "</JobLink>"
+                        updateDoc += "<MobileDevice>" & dr(0)("DeviceName").ToString & "</MobileDevice>"
+                        updateDoc += "<Status>logged</Status>"
+                        updateDoc += "<SendDate>" & formatDate(Now.ToString) & "</SendDate>"
+                        updateDoc += "<latitude></latitude>"
+                        updateDoc += "<longitude></longitude>"
+                        updateDoc += "<barcode></barcode>"
+                        updateDoc += "<report></report></TECHCALL>"
 
-                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, [string])
+                        params(0) = New System.Data.SqlClient.SqlParameter("@UpdateDoc", SqlDbType.VarChar, -1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, updateDoc)
                         QueryExecuter("USP_MB_UPDATESERVICESTATUS", params)
                     End If
                 End With
