@@ -681,12 +681,12 @@ Public Class SimulateLsnService
         Dim ds As DataSet = New DataSet
 
         Try
-            Dim paramale(1) As System.Data.SqlClient.SqlParameter
+            Dim detailParams(1) As System.Data.SqlClient.SqlParameter
             ' A size of -1 makes @ProcOutPut varchar(max), so the whole XML detail document fits.
             ' QueryExecuter turns this output parameter into the DataSet.
-            paramale(0) = New System.Data.SqlClient.SqlParameter("@ProcOutPut", SqlDbType.VarChar, -1, ParameterDirection.Output, False, 10, 0, "", DataRowVersion.Current, "")
-            paramale(1) = New System.Data.SqlClient.SqlParameter("@NotifyID", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, jobID)
-            ds = QueryExecuter("USP_MB_NOTIFY_DETAILS", paramale)
+            detailParams(0) = New System.Data.SqlClient.SqlParameter("@ProcOutPut", SqlDbType.VarChar, -1, ParameterDirection.Output, False, 10, 0, "", DataRowVersion.Current, "")
+            detailParams(1) = New System.Data.SqlClient.SqlParameter("@NotifyID", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, jobID)
+            ds = QueryExecuter("USP_MB_NOTIFY_DETAILS", detailParams)
             Dim dr() As DataRow
             ' If QueryExecuter returned Nothing, this line throws and the catch writes a failed
             ' status.
@@ -783,10 +783,10 @@ Public Class SimulateLsnService
         Dim m As mobileEngine.mobile = New mobileEngine.mobile
 
         Try
-            Dim paramale(1) As System.Data.SqlClient.SqlParameter
-            paramale(0) = New System.Data.SqlClient.SqlParameter("@ProcOutPut", SqlDbType.VarChar, -1, ParameterDirection.Output, False, 10, 0, "", DataRowVersion.Current, "")
-            paramale(1) = New System.Data.SqlClient.SqlParameter("@NotifyID", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, jobID)
-            ds = QueryExecuter("USP_MB_NOTIFY_DETAILS", paramale)
+            Dim detailParams(1) As System.Data.SqlClient.SqlParameter
+            detailParams(0) = New System.Data.SqlClient.SqlParameter("@ProcOutPut", SqlDbType.VarChar, -1, ParameterDirection.Output, False, 10, 0, "", DataRowVersion.Current, "")
+            detailParams(1) = New System.Data.SqlClient.SqlParameter("@NotifyID", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, jobID)
+            ds = QueryExecuter("USP_MB_NOTIFY_DETAILS", detailParams)
 
             Dim dr() As DataRow
             dr = ds.Tables("NOTIFYDETAIL").Select(Nothing)
@@ -849,7 +849,7 @@ Public Class SimulateLsnService
     ''' communication.
     ''' </summary>
     Private Sub logMessage(ByVal notifyID As Integer, ByVal mobileDevice As String)
-        Dim error_ As String = Nothing
+        Dim errorText As String = Nothing
         Dim msgStr As String = Nothing
         Dim ds As DataSet = New DataSet
         'LOGS A MESSAGE SENT FROM THE LISTENER
@@ -887,9 +887,9 @@ Public Class SimulateLsnService
                 ' A failed send is recorded under commType MESSAGE with status failed. A
                 ' successful one is recorded under MESSAGING with status success.
                 If msgResult = False Then
-                    updateCommunication("MESSAGE", "failed", notifyID, mobileDevice, msgStr, Nothing, Nothing, Nothing, Nothing, Now.ToString, error_, 0)
+                    updateCommunication("MESSAGE", "failed", notifyID, mobileDevice, msgStr, Nothing, Nothing, Nothing, Nothing, Now.ToString, errorText, 0)
                 Else
-                    updateCommunication("MESSAGING", "success", notifyID, mobileDevice, msgStr, Nothing, Nothing, Nothing, Nothing, Now.ToString, error_, 0)
+                    updateCommunication("MESSAGING", "success", notifyID, mobileDevice, msgStr, Nothing, Nothing, Nothing, Nothing, Now.ToString, errorText, 0)
                 End If
             End If
         Catch ex As Exception
@@ -1385,15 +1385,15 @@ Public Class SimulateLsnService
                     Dim userID As String = comm.values(1)
                     Dim areaID As String = comm.values(2)
                     Dim vehicleID As String = comm.values(3)
-                    Dim lat As String = comm.values(4)
-                    Dim [long] As String = comm.values(5)
+                    Dim latitude As String = comm.values(4)
+                    Dim longitude As String = comm.values(5)
                     Dim logDate As String = comm.values(6)
                     Dim deviceID As String = comm.values(7)
                     Select Case comm.status
                         Case "new"
-                            Call updateCommunication("PANIC", "new", panicID, deviceID, userID, vehicleID, areaID, lat, [long], logDate, Nothing, 0)
+                            Call updateCommunication("PANIC", "new", panicID, deviceID, userID, vehicleID, areaID, latitude, longitude, logDate, Nothing, 0)
                         Case "closed"
-                            Call updateCommunication("PANIC", "closed", panicID, deviceID, userID, vehicleID, areaID, lat, [long], logDate, Nothing, 0)
+                            Call updateCommunication("PANIC", "closed", panicID, deviceID, userID, vehicleID, areaID, latitude, longitude, logDate, Nothing, 0)
                     End Select
                 Case "message"
                     Select Case comm.status
@@ -1573,10 +1573,9 @@ Public Class SimulateLsnService
 
 
     ''' <summary>
-    ''' Records a login or logout through USP_MB_DEVICELOGIN_1. LogAction carries the param
-    ''' argument.
+    ''' Records a login or logout, named by logAction, through USP_MB_DEVICELOGIN_1.
     ''' </summary>
-    Private Sub updateLoginStatus(ByVal userCode As String, ByVal deviceID As String, ByVal areaCode As String, ByVal vehicleCode As String, ByVal loginTime As String, ByVal jobName As String, ByVal param As String)
+    Private Sub updateLoginStatus(ByVal userCode As String, ByVal deviceID As String, ByVal areaCode As String, ByVal vehicleCode As String, ByVal loginTime As String, ByVal jobName As String, ByVal logAction As String)
         Try
 
             Dim params(6) As System.Data.SqlClient.SqlParameter
@@ -1589,7 +1588,7 @@ Public Class SimulateLsnService
             ' The formatted date text is converted to DateTime when the command runs.
             params(4) = New System.Data.SqlClient.SqlParameter("@LoginTime", SqlDbType.DateTime, 1, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, formatDate(loginTime))
             params(5) = New System.Data.SqlClient.SqlParameter("@JobName", SqlDbType.VarChar, 100, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, If(jobName, String.Empty))
-            params(6) = New System.Data.SqlClient.SqlParameter("@LogAction", SqlDbType.VarChar, 10, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, param)
+            params(6) = New System.Data.SqlClient.SqlParameter("@LogAction", SqlDbType.VarChar, 10, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Current, logAction)
 
             QueryExecuter("USP_MB_DEVICELOGIN_1", params)
         Catch ex As Exception
@@ -2293,16 +2292,16 @@ Public Class SimulateLsnService
             Dim conn2 As SqlClient.SqlConnection = New SqlClient.SqlConnection(mainDBConnString)
             conn2.Open()
             Dim jobNameStr As String = "SELECT * FROM mb_jobDefinition INNER JOIN mb_Users ON mb_Users.jobID = mb_jobDefinition.jobID WHERE mb_Users.userID=@userID"
-            Dim jocNameCmd As New SqlClient.SqlCommand(jobNameStr, conn2)
-            jocNameCmd.Parameters.AddWithValue("@userID", If(userID, String.Empty))
+            Dim jobNameCmd As New SqlClient.SqlCommand(jobNameStr, conn2)
+            jobNameCmd.Parameters.AddWithValue("@userID", If(userID, String.Empty))
             Dim reader As SqlClient.SqlDataReader
             Dim jobName As String
-            reader = jocNameCmd.ExecuteReader
+            reader = jobNameCmd.ExecuteReader
             If reader.Read() Then
                 jobName = reader.Item("jobName")
             End If
             reader.Close()
-            jocNameCmd.Dispose()
+            jobNameCmd.Dispose()
             conn2.Dispose()
             Return jobName
         Catch ex As Exception
