@@ -41,19 +41,19 @@ Module settings
     ''' <param name="fieldName">Identifier of the field requiring a new identifier</param>
     ''' <returns>Integer</returns>
     Private Function getNextID(ByVal tableName As String, ByVal fieldName As String) As Integer
-        Dim dt As New DataSet
+        Dim ds As New DataSet
         Dim tmp As Integer = 0
 
         Try
-            dt = FillDataSet(historyLog)
+            ds = FillDataSet(historyLog)
             Dim rows() As DataRow
-            Dim filterArg As String = fieldName & " ASC"
+            Dim sortOrder As String = fieldName & " ASC"
             ' A Nothing filter selects every current row, and deleted rows are left out.
-            rows = dt.Tables(tableName).Select(Nothing, filterArg, DataViewRowState.CurrentRows)
+            rows = ds.Tables(tableName).Select(Nothing, sortOrder, DataViewRowState.CurrentRows)
             If rows.Length > 0 Then
                 ' With n rows, the value comes from table row n-1. For example, a histID of 7
                 ' there gives 8.
-                tmp = CInt(dt.Tables(tableName).Rows(UBound(rows))(fieldName).ToString)
+                tmp = CInt(ds.Tables(tableName).Rows(UBound(rows))(fieldName).ToString)
             Else
                 tmp = 0
             End If
@@ -179,22 +179,22 @@ Module settings
                     createHistoryLog()
                 End If
 
-                Dim dt As New DataSet
-                dt = FillDataSet(historyLog)
+                Dim ds As New DataSet
+                ds = FillDataSet(historyLog)
 
                 Dim dr As DataRow
 
-                dr = dt.Tables("histItem").NewRow
+                dr = ds.Tables("histItem").NewRow
 
                 dr("histID") = getNextID("histItem", "histID")
                 dr("histTime") = Now.ToString
                 dr("histEvent") = eventDesc
                 dr("histStatus") = status
 
-                dt.Tables("histItem").Rows.Add(dr)
+                ds.Tables("histItem").Rows.Add(dr)
 
                 ' The whole file is rewritten for each event.
-                dt.WriteXml(historyLog, XmlWriteMode.WriteSchema)
+                ds.WriteXml(historyLog, XmlWriteMode.WriteSchema)
             End If
         Catch ex As Exception
 

@@ -24,11 +24,11 @@ Module textFiles
                                 ByVal append As Boolean, _
                               Optional ByVal ErrInfo As String = "") As Boolean
         Dim bAns As Boolean = False
-        Dim objReader As StreamWriter
+        Dim objWriter As StreamWriter
         Try
-            objReader = New StreamWriter(FullPath, append)
-            objReader.Write(strData)
-            objReader.Close()
+            objWriter = New StreamWriter(FullPath, append)
+            objWriter.Write(strData)
+            objWriter.Close()
             bAns = True
         Catch Ex As Exception
             MsgBox("There was an error writing to a file : " & vbNewLine & Ex.Message, MsgBoxStyle.Exclamation, "Error")
