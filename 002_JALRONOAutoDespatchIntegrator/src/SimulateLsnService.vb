@@ -190,7 +190,7 @@ Public Class SimulateLsnService
         Dim server As String = New SqlClient.SqlConnectionStringBuilder(svr).DataSource
 
         ' For the example above this gives "PCNAME [S1].[D1]".
-        Dim appInfo As String = (localPcName + " [" + server + "].[" + database + "]").ToString()
+        Dim appInfo As String = localPcName + " [" + server + "].[" + database + "]"
 
         Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(LsnConnString)
 
@@ -199,11 +199,11 @@ Public Class SimulateLsnService
                 conn.Open()
                 command.CommandType = CommandType.StoredProcedure
                 command.Parameters.Add(New SqlClient.SqlParameter("@AppName", "SIMULATELSNSERVICE"))
-                command.Parameters.Add(New SqlClient.SqlParameter("@AppInfo", appInfo.ToString))
+                command.Parameters.Add(New SqlClient.SqlParameter("@AppInfo", appInfo))
                 command.Parameters.Add(New SqlClient.SqlParameter("@AppVersion", appVersion.ToString))
                 command.Parameters.Add(New SqlClient.SqlParameter("@VersionDt", versionDt))
-                command.Parameters.Add(New SqlClient.SqlParameter("@LocalIp", localIp.ToString))
-                command.Parameters.Add(New SqlClient.SqlParameter("@LocalPcName", localPcName.ToString))
+                command.Parameters.Add(New SqlClient.SqlParameter("@LocalIp", localIp))
+                command.Parameters.Add(New SqlClient.SqlParameter("@LocalPcName", localPcName))
 
                 command.ExecuteNonQuery()
 
@@ -1117,8 +1117,7 @@ Public Class SimulateLsnService
     ''' </summary>
     Private Function formatDate(ByVal dateString As String) As String
         Try
-            Dim newDate As String = System.Convert.ToDateTime(dateString).ToString("dd MMM yyyy HH:mm:ss")
-            Return newDate
+            Return System.Convert.ToDateTime(dateString).ToString("dd MMM yyyy HH:mm:ss")
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: FormatDate")
         End Try
@@ -1132,8 +1131,7 @@ Public Class SimulateLsnService
     Private Function RandomNumber(ByVal min As Integer,
             ByVal max As Integer) As Integer
         Try
-            Dim Generator As System.Random = New System.Random()
-            Return Generator.Next(min, max)
+            Return New System.Random().Next(min, max)
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: RandomNumber")
         End Try
@@ -2440,7 +2438,6 @@ Public Class SimulateLsnService
     ''' A done value of "0" gives 'new', "3" gives 'closed', and any other value is skipped.
     ''' </summary>
     Public Function getPanicInformation(ByVal clientID As Integer, ByVal err As String) As communication()
-        Dim panicOut() As communication
         Dim panic() As communication
         Dim db As Microsoft.Practices.EnterpriseLibrary.Data.Database = Nothing
         Dim dbCommand As System.Data.Common.DbCommand = Nothing
@@ -2480,7 +2477,6 @@ Public Class SimulateLsnService
                         End Select
                     Next
                 End If
-                panicOut = panic
             End If
         Catch ex As Exception
             Call ErrorLog.Log(ex, "METHOD: GetPanicInformation")
@@ -2498,6 +2494,6 @@ Public Class SimulateLsnService
 
         End Try
         ' Stays Nothing when the procedure returns no table or no matching rows.
-        Return panicOut
+        Return panic
     End Function
 End Class
