@@ -107,10 +107,7 @@ Module settings
     ''' </summary>
     Public Function getErrorDataset() As DataSet
         Try
-            Dim tmp As New DataSet
-            tmp = FillDataSet(errorLog)
-
-            Return tmp
+            Return FillDataSet(errorLog)
         Catch ex As Exception
             MsgBox(ex.Message & ": getErrorDataSet")
             Return Nothing
@@ -119,10 +116,7 @@ Module settings
 
     Public Function getHistoryDataset() As DataSet
         Try
-            Dim tmp As New DataSet
-            tmp = FillDataSet(historyLog)
-
-            Return tmp
+            Return FillDataSet(historyLog)
         Catch ex As Exception
             MsgBox(ex.Message & ": getHistoryDataSet")
             Return Nothing
