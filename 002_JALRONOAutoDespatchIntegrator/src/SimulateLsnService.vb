@@ -1139,7 +1139,9 @@ Public Class SimulateLsnService
 
     ''' <summary>
     ''' Writes a responder's status back to the listener as an UPDATE OB STATUS document. Status and
-    ''' report are upper-cased, so 'OutOfAreaArrival' goes out as 'OUTOFAREAARRIVAL'.
+    ''' report are upper-cased, so 'OutOfAreaArrival' goes out as 'OUTOFAREAARRIVAL', and the
+    ''' report's entities stay lower-case. A filed report is stored as its FEEDBACK document and goes
+    ''' out once; a decline reason is escaped into the FEEDBACK element.
     ''' </summary>
     Private Sub updateResponseStatus(ByVal notifyID As String, ByVal OBNumber As String, ByVal mobileDevice As String, ByVal status As String, ByVal sendDate As String, ByVal latitude As String, ByVal longitude As String, ByVal barcode As String, ByVal report As String)
         Try
@@ -1147,11 +1149,12 @@ Public Class SimulateLsnService
             Dim dal As DAL = New DAL
             Dim reportString As String = "<FEEDBACK>"
             If report = Nothing Then
-                reportString += "<ACCESS></ACCESS><COMMS></COMMS><KEYHOLDER></KEYHOLDER><PASSWORD></PASSWORD><REPORTTEXT></REPORTTEXT><REPORTCODE></REPORTCODE>"
+                reportString += "<ACCESS></ACCESS><COMMS></COMMS><KEYHOLDER></KEYHOLDER><PASSWORD></PASSWORD><REPORTTEXT></REPORTTEXT><REPORTCODE></REPORTCODE></FEEDBACK>"
+            ElseIf report.StartsWith("<FEEDBACK>") Then
+                reportString = report
             Else
-                reportString += report
+                reportString += System.Security.SecurityElement.Escape(report) & "</FEEDBACK>"
             End If
-            reportString += "</FEEDBACK>"
             Dim updateStr As String = "<DESPATCH>"
             updateStr += "<NOTIFYID>" & notifyID & "</NOTIFYID>"
             updateStr += "<OBNUMBER>" & OBNumber & "</OBNUMBER>"
@@ -1161,7 +1164,7 @@ Public Class SimulateLsnService
             updateStr += "<LATITUDE>" & latitude & "</LATITUDE>"
             updateStr += "<LONGITUDE>" & longitude & "</LONGITUDE>"
             updateStr += "<BARCODE>" & barcode & "</BARCODE>"
-            updateStr += "<REPORT>" & UCase(reportString) & "</REPORT></DESPATCH>"
+            updateStr += "<REPORT>" & System.Text.RegularExpressions.Regex.Replace(UCase(reportString), "&[A-Z]+;", Function(m) LCase(m.Value)) & "</REPORT></DESPATCH>"
 
             dal.updateListener(mobileDevice, "UPDATE OB STATUS", updateStr)
 

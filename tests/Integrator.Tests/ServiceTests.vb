@@ -165,6 +165,12 @@ Public Class ServiceTests
         Dim message As New Xml.XmlDocument
         message.LoadXml(WaitFor(Function() ListenerScalar("SELECT UpdateDoc FROM ListenerUpdates WHERE UpdateType = 'MESSAGING' AND MobileDevice = @p0", device)))
         Assert.Equal("Fish & chips <hot>", message.SelectSingleNode("//MSG").InnerText)
+        ' A closed response, whose report the engine stored as a FEEDBACK document with & escaped
+        Scalar("INSERT INTO mb_Responses (listenerID, deviceID, clientCode, userID, status, done, endTime, report) VALUES (@p0, @p0, 1, 'CPTR7', 'closed', 0, getDate(), '<FEEDBACK><ACCESS>1</ACCESS><COMMS>1</COMMS><KEYHOLDER>Jan</KEYHOLDER><PASSWORD>CORRECT</PASSWORD><REPORTTEXT>Gate &amp; door open</REPORTTEXT><REPORTCODE>0</REPORTCODE></FEEDBACK>')", device)
+        Dim closed As New Xml.XmlDocument
+        closed.LoadXml(ListenerUpdate("<MOBILEDEVICE>" & device & "</MOBILEDEVICE>"))
+        Assert.Single(closed.SelectNodes("//FEEDBACK"))
+        Assert.Equal("GATE & DOOR OPEN", closed.SelectSingleNode("//REPORTTEXT").InnerText)
         ' A user with a job
         Dim patrol As String = SignedOn()
         Dim user As Integer = CInt(Scalar("INSERT INTO mb_Users (username, jobID) VALUES ('patrol', 7007); SELECT CAST(scope_identity() AS int)"))
